@@ -196,7 +196,7 @@ Namespace Oracle.DataAccess.Client
                     ElseIf TypeOf value Is Double Then
                         value = Convert.ToDecimal(CDbl(value))
                     End If
-                    If mtypFields(i) Is Nothing AndAlso Not IsDBNull(value) Then mtypFields(i) = value.GetType()
+                    If mtypFields(i) Is Nothing AndAlso Not TypeOf value Is DBNull Then mtypFields(i) = value.GetType()
                     values(i) = value
                 Next
                 mRows.Add(values)
