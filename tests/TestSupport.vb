@@ -81,6 +81,15 @@ Friend Module Dialog
         Return frm
     End Function
 
+    ''' <summary>Does the host's part before the dialog: its own connection and transaction, committed after work.</summary>
+    Public Sub InTransaction(ByVal frm As Frm買掛売掛明細.mFrm買掛売掛明細, ByVal db As TestDb, ByVal work As Action)
+        frm.gcnnMate = db.Connect()
+        frm.gintIni会社 = 1
+        frm.mtrnOracle = frm.gcnnMate.BeginTransaction()
+        work()
+        frm.mtrnOracle.Commit()
+    End Sub
+
     ''' <summary>Groups by the given 基本 items in order; flags the 取得 and 明細 items.</summary>
     Public Sub Ask(ByVal frm As Frm買掛売掛明細.mFrm買掛売掛明細, ByVal groups() As Integer, ByVal items() As Integer, ByVal details() As Integer)
         For i As Integer = 0 To groups.Length - 1
