@@ -104,7 +104,7 @@ Namespace clsCommDB
         ''' <summary>Appends one line to Frm.log under the settings' log path (mstrPATH when none is set).</summary>
         Private Sub WriteLog(ByVal strKind As String, ByVal strText As String, ByVal strSQL As String)
             Dim folder As String = If(String.IsNullOrEmpty(Xml初期設定.XmlLOG_PATH), mstrPATH, Xml初期設定.XmlLOG_PATH)
-            Directory.CreateDirectory(folder)
+            If folder <> "" Then Directory.CreateDirectory(folder)
             File.AppendAllText(Path.Combine(folder, "Frm.log"),
                                String.Join(vbTab, Date.Now.ToString("yyyy/MM/dd HH:mm:ss"), strKind, strText, strSQL.Replace(vbCrLf, " ").Replace(vbLf, " ")) & vbLf)
         End Sub
