@@ -121,7 +121,9 @@ Friend Module Dialog
         Using timer As New Timer With {.Interval = 50}
             AddHandler timer.Tick, Sub()
                                        For Each box As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) Not TypeOf f Is Frm買掛売掛明細.mFrm買掛売掛明細).ToList()
-                                           texts.Add(String.Join(" ", box.Controls.Cast(Of Control)().Select(Function(c) c.Text)) & box.Text)
+                                           ' Mono's message box paints its text, which it keeps in a private field.
+                                           Dim field = box.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                                           texts.Add(If(field Is Nothing, box.Text, CStr(field.GetValue(box))))
                                            box.Close()
                                        Next
                                    End Sub
