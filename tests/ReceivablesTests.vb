@@ -150,4 +150,46 @@ Public Class ReceivablesTests
         Assert.Equal("GDENP=1 GGYO=1 SYOHNNM=COMMON", Dump(names.gudtOutTable_1, "GDENP", "GGYO", "SYOHNNM").Split(CChar(vbLf))(0))
     End Sub
 
+    <Fact>
+    Public Sub Receivables_kaurkan_variants_store_off_start_date_out_and_jutzt()
+        Dim db As New TestDb(Data)
+        ' One KAURKAN row per customer with TTENPO 0: only gblnKaurkanTenpoOff leaves the store out of the join.
+        Dim storeOff As Func(Of Boolean, String) =
+            Function(switch) Dump(Run(Sub(f)
+                                          InTransaction(f, db, Sub()
+                                                                   f.FncKAURkan_Delete(1, 1)
+                                                                   f.FncKAURKAN_Insert(1, 1, 1, 20260131, 20260201, 20260228)
+                                                                   f.FncKAURKAN_Insert(1, 1, 2, 20260115, 20260201, 20260228)
+                                                               End Sub)
+                                          Ask(f, {4}, {56}, {6})
+                                          f.gblnKaurkanTenpoOff = switch
+                                      End Sub).gudtOutTable_1, "GKAYKU", "UR_URTZT_A_HARAI")
+        Assert.Equal("GKAYKU=1 UR_URTZT_A_HARAI=2500" & vbLf & "GKAYKU=2 UR_URTZT_A_HARAI=1800", storeOff(True))
+        Assert.Equal("", storeOff(False))
+
+        ' With KAURKAN starting on the 5th, gblnKAZanGetSDateOut leaves that day's slips out.
+        Dim startOut As Func(Of Boolean, String) =
+            Function(switch) Dump(Run(Sub(f)
+                                          InTransaction(f, db, Sub()
+                                                                   f.FncKAURkan_Delete(1, 1)
+                                                                   f.FncKAURKAN_URInsert(1, 1, 1, 1, 2, 20260205, 20260228)
+                                                               End Sub)
+                                          Ask(f, {4}, {53}, {7})
+                                          f.gblnKAZanGetSDateOut = switch
+                                      End Sub).gudtOutTable_1, "GKAYKU", "UR_MEISAI_URI")
+        Assert.Equal("GKAYKU=1 UR_MEISAI_URI=3700", startOut(False))
+        Assert.Equal("GKAYKU=1 UR_MEISAI_URI=700", startOut(True))
+
+        ' gblnUseJUTZT reads the JUTZT lines (KUBN 11 for slip KUBN 1) and takes amounts from their URTZM line.
+        Using cnn = db.Connect()
+            TestDb.Exec(cnn, "INSERT INTO JUTZT (KAISYA, TENPO, S_DATE, REGNO, DENP, GYO, BGYO, KUBN, KYAKU, NIBSEQ1) VALUES (1, 1, 20260205, 1, 1, 1, 0, 11, 1, 77)")
+        End Using
+        Dim jutzt = Run(Sub(f)
+                            PrepareKaurkan(f, db)
+                            Ask(f, {6, 10}, {58}, {8})
+                            f.gblnUseJUTZT = True
+                        End Sub)
+        Assert.Equal("GDENP=1 GGYO=1 UR_URTZM_A_NIBSEQ1=77 UR_URTZM_A_NYUKIN=2000", Dump(jutzt.gudtOutTable_1, "GDENP", "GGYO", "UR_URTZM_A_NIBSEQ1", "UR_URTZM_A_NYUKIN"))
+    End Sub
+
 End Class
