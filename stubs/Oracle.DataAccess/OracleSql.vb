@@ -57,14 +57,14 @@ Namespace Oracle.DataAccess.Client
                 Dim endAt As Integer = -1
                 If chars(i) = "'"c Then
                     endAt = sql.IndexOf("'"c, i + 1)
+                    If endAt < 0 Then endAt = chars.Length - 1
                 ElseIf chars(i) = "/"c AndAlso i + 1 < chars.Length AndAlso chars(i + 1) = "*"c Then
                     endAt = sql.IndexOf("*/", i + 2)
-                    If endAt >= 0 Then endAt += 1
+                    endAt = If(endAt < 0, chars.Length - 1, endAt + 1)
                 ElseIf chars(i) = "-"c AndAlso i + 1 < chars.Length AndAlso chars(i + 1) = "-"c Then
                     endAt = sql.IndexOf(ChrW(10), i)
                     If endAt < 0 Then endAt = chars.Length - 1
                 End If
-                If endAt < 0 AndAlso (chars(i) = "'"c OrElse chars(i) = "/"c AndAlso i + 1 < chars.Length AndAlso chars(i + 1) = "*"c) Then endAt = chars.Length - 1
                 If endAt >= 0 Then
                     For j As Integer = i To endAt
                         chars(j) = "~"c
