@@ -260,7 +260,7 @@ Partial Public Class mFrm買掛売掛明細
     End Function
     ''' <summary>
     ''' Stores the smallest SDATE and EDATE among KAURKAN rows of this store, terminal and supplier
-    ''' in gintSDATE and gintEDATE. Returns False when the query fails.
+    ''' in gintSDATE and gintEDATE. Returns False when the query fails or no row matches.
     ''' </summary>
     Public Function FncSIIRE_SDateEDate_Get(ByVal intTENPO As Integer _
                                            , ByVal intTNMTNO As Integer _
@@ -291,8 +291,13 @@ Partial Public Class mFrm買掛売掛明細
             With mdrdMate
                 If .HasRows = True Then
                     If .Read = True Then
-                        gintSDATE = CInt(mdrdMate.Item("S_DATE"))
-                        gintEDATE = CInt(mdrdMate.Item("E_DATE"))
+                        ' MIN over no matching rows still returns one row holding NULL: no row matches.
+                        If IsDBNull(mdrdMate.Item("S_DATE")) = True Then
+                            blnRet = False
+                        Else
+                            gintSDATE = CInt(mdrdMate.Item("S_DATE"))
+                            gintEDATE = CInt(mdrdMate.Item("E_DATE"))
+                        End If
                     End If
                 Else
                     blnRet = False

@@ -91,6 +91,8 @@ Public Class KaurkanTests
         Assert.Equal({20260201, 20260228}, {frm.gintSDATE, frm.gintEDATE})
         Assert.True(frm.FncSIIRE_SDateEDate_Get(1, 1, 99999, 101))
         Assert.Equal({20260110, 20260131}, {frm.gintSDATE, frm.gintEDATE})
+        ' Store 5 has no row: False (0), then both dates read 0.
+        Assert.Equal({0, 0, 0}, {CInt(frm.FncSIIRE_SDateEDate_Get(1, 1, 5, 101)), frm.gintSDATE, frm.gintEDATE})
         frm.mtrnOracle.Commit()
 
         TestDb.Exec(frm.gcnnMate, "DROP TABLE SITZT")
