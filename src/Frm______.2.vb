@@ -292,7 +292,7 @@ Partial Public Class mFrm買掛売掛明細
                 '顧客はずす
                 If intBUF = 4 Or intBUF = 11 Or intBUF > C_顧客 Then
                     GoTo NEXT_LOOP
-                Else
+                ElseIf Not Me.mstrSQL_Group.EndsWith(" GROUP BY  ") Then
                     Me.mstrSQL_Head = Me.mstrSQL_Head & " , "
                     Me.mstrSQL_Group = Me.mstrSQL_Group & " , "
 
@@ -619,6 +619,7 @@ NEXT_LOOP:
             Me.mdtb明細.Load(Me.mdrdMate, LoadOption.PreserveChanges)
             fncDATA_Get = Me.mdtb明細.Rows.Count
         Catch ex As Exception
+            If Me.mdrdMate IsNot Nothing Then Me.mdrdMate.Close()
             Me.gobjCommDB.psbログ出力ERR("," & Me.gstrPGMID, mstrSQL, Nothing)
             ' A failed query logs the SQL, stops the remaining items through gblnCancel and
             ' returns -1.

@@ -628,7 +628,7 @@ Partial Public Class mFrm買掛売掛明細
         mstrSQL_Where = mstrSQL_Where & "  AND  " & gintIni会社 & " = B.KAISYA(+)"
         ' KMF is joined on ZCD, which comes from KAURKAN Y.CD rather than from A.KYAKU. The (+)
         ' keeps balances whose code has no KMF row, and NVL then yields a blank name.
-        mstrSQL_Where = mstrSQL_Where & "  AND  Z.ZCD    = B.CCD(+)"
+        mstrSQL_Where = mstrSQL_Where & "  AND  Z.ZCD    = B.CD(+)"
         mstrSQL_Group = ""
 
         ' テーブルリンク用ﾌﾗｸﾞのクリア

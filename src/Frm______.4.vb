@@ -168,7 +168,7 @@ Partial Public Class mFrm買掛売掛明細
         '----- 2007/11/22伝票売掛ｶｰﾄﾞ繰越対応 [Append] Start
 
         mstrSQL_Where = mstrSQL_Where & "  AND  " & gintIni会社 & " = B.KAISYA(+)"
-        mstrSQL_Where = mstrSQL_Where & "  AND  Z.ZCD    = B.CCD(+)"
+        mstrSQL_Where = mstrSQL_Where & "  AND  Z.ZCD    = B.CD(+)"
 
         '----- 2007/11/22伝票売掛ｶｰﾄﾞ繰越対応 [Append] End
 
@@ -253,9 +253,9 @@ Partial Public Class mFrm買掛売掛明細
                         GoTo JunpSaki
                 End Select
                 ' A comma is added for 1, 2, 4 to 6, 8 to 10 and 13. No comma is added for 3, 7 or
-                ' any other number above 10, since those emit no column. A new column number needs
-                ' a matching entry here.
-                If ((pintGet = 3) Or (pintGet = 7)) = True Or (pintGet <= C_ヒント Or pintGet = 13) = False Then
+                ' any other number above 10, since those emit no column, nor before the first column
+                ' that is emitted. A new column number needs a matching entry here.
+                If ((pintGet = 3) Or (pintGet = 7)) = True Or (pintGet <= C_ヒント Or pintGet = 13) = False Or mstrSQL_Group.EndsWith(" GROUP BY  ") Then
                 Else
                     mstrSQL_Head = mstrSQL_Head & " , "
                     mstrSQL_Group = mstrSQL_Group & " , "
@@ -372,12 +372,12 @@ JunpSaki:
 
     End Sub
     ''' <summary>
-    ''' Z is keyed by customer only, and the date is fixed to the start of the range. Every KAURKAN
-    ''' row for a customer repeats that customer's balance rows.
+    ''' Z is keyed by customer only, and the date is fixed to the start of the range. DISTINCT keeps
+    ''' one Z row per customer, however many KAURKAN rows it has.
     ''' </summary>
     Private Sub subUR繰越KAURKAN_ADD_A2()
         mstrSQL_From = mstrSQL_From & " INNER JOIN ( "
-        mstrSQL_From = mstrSQL_From & " SELECT Y.CD as ZKYAKU FROM KAURKAN Y  "
+        mstrSQL_From = mstrSQL_From & " SELECT DISTINCT Y.CD as ZKYAKU FROM KAURKAN Y  "
         mstrSQL_From = mstrSQL_From & " WHERE Y.KAISYA = " & gintIni会社
         mstrSQL_From = mstrSQL_From & "   AND Y.TENPO  = " & gintIni店舗
         mstrSQL_From = mstrSQL_From & "   AND Y.TNMTNO = " & gintIni端末 & " ) Z"
@@ -413,7 +413,7 @@ JunpSaki:
             If i_mintGroup = 0 Then
                 mstrSQL_Group = mstrSQL_Group & " GROUP BY  "
             Else
-                If ((pintGet = 3) Or (pintGet = 7)) = True Or (pintGet <= C_ヒント Or pintGet = 13) = False Then
+                If ((pintGet = 3) Or (pintGet = 7)) = True Or (pintGet <= C_ヒント Or pintGet = 13) = False Or mstrSQL_Group.EndsWith(" GROUP BY  ") Then
                 Else
                     mstrSQL_Head = mstrSQL_Head & " , "
                     mstrSQL_Group = mstrSQL_Group & " , "
@@ -524,8 +524,6 @@ JunpSaki:
 
         sub売掛_アイテム(int取得)
 
-        ' Z is tied to A only by the A.KYAKU = Z.ZKYAKU condition added here, and only when
-        ' gPara基本(4).blnWhereFlag is set.
         sub売掛_Where()
 
         mstrSQL = mstrSQL_Head & mstrSQL_Item & mstrSQL_From & mstrSQL_Where & mstrSQL_Group
@@ -534,7 +532,8 @@ JunpSaki:
 
     ''' <summary>
     ''' Builds Z as the list of KMF customer codes with KAKFLG 0 for this company. It is filtered by
-    ''' the parent-resolved customer range and, when flagged, by customer class.
+    ''' the parent-resolved customer range and, when flagged, by customer class. A.KYAKU is always
+    ''' tied to Z, so Z filters the customers and never multiplies the rows.
     ''' </summary>
     Private Sub sub売掛明細_From()
 
@@ -580,6 +579,7 @@ JunpSaki:
         ' GROUP BY X.CD leaves each code once in Z, so the join does not multiply slip rows.
         mstrSQL_From = mstrSQL_From & "　GROUP BY X.CD "
         mstrSQL_From = mstrSQL_From & "  ) Z "
+        mstrSQL_Where = mstrSQL_Where & "  AND  A.KYAKU = Z.ZKYAKU "
 
     End Sub
     ''' <summary>

@@ -12,7 +12,8 @@ Partial Public Class mFrm買掛売掛明細
 
         For i = 0 To mintGROUP_Max
             i基本 = mintGroup(i)
-            ' The first column carries no comma because it follows SELECT and the hint directly.
+            ' The first column emitted carries no comma because it follows SELECT and the hint
+            ' directly, even when an earlier group code emitted nothing.
             If i = 0 Then
 
                 mstrSQL_Group = mstrSQL_Group & " GROUP BY  "
@@ -20,7 +21,7 @@ Partial Public Class mFrm買掛売掛明細
                 ' The jump skips only the separator; the Select below still runs, but codes 3, 7
                 ' and anything above C_ヒント append nothing there, so leaving out the comma avoids a
                 ' dangling one.
-                If i基本 = 3 Or i基本 = 7 Or i基本 > C_ヒント Then GoTo NEXT_i
+                If i基本 = 3 Or i基本 = 7 Or i基本 > C_ヒント Or mstrSQL_Group.EndsWith(" GROUP BY  ") Then GoTo NEXT_i
                 mstrSQL_Head = mstrSQL_Head & " , "
                 mstrSQL_Group = mstrSQL_Group & " , "
             End If

@@ -183,7 +183,7 @@ Partial Public Class mFrm買掛売掛明細
                     Case 1     '金額
                         ' When gblnBudumi is True the TSKKEIN and TAXSKKIN columns are used,
                         ' otherwise TKKEIN and TAXKKIN, with the same terms. Balance = amounts
-                        ' of KUBN 1, 2, 3, 21, 23 plus tax of KUBN 1, 2, 20, 29 minus SKEI of
+                        ' of KUBN 1, 2, 3, 21, 23 plus tax of KUBN 1, 2, 3, 20, 29 minus SKEI of
                         ' KUBN 30 to 39. Example: KUBN 1 with amount 1000 and tax 100, plus
                         ' KUBN 30 with SKEI 50, gives 1050.
                         If gblnBudumi = True Then
@@ -192,6 +192,7 @@ Partial Public Class mFrm買掛売掛明細
                             mstrSQL_Item = mstrSQL_Item & "  +SUM(DECODE (A.KUBN ,2 ,NVL(A.TSKKEIN  ,0 ),0)) "
                             mstrSQL_Item = mstrSQL_Item & "  +SUM(DECODE (A.KUBN ,2 ,NVL(A.TAXSKKIN ,0 ),0)) "
                             mstrSQL_Item = mstrSQL_Item & "  +SUM(DECODE (A.KUBN ,3 ,NVL(A.TSKKEIN  ,0 ),0)) "
+                            mstrSQL_Item = mstrSQL_Item & "  +SUM(DECODE (A.KUBN ,3 ,NVL(A.TAXSKKIN ,0 ),0)) "
                             mstrSQL_Item = mstrSQL_Item & "  +SUM(DECODE (A.KUBN ,20,NVL(A.TAXSKKIN ,0 ),0)) "
                             mstrSQL_Item = mstrSQL_Item & "  +SUM(DECODE (A.KUBN ,21 ,NVL(A.TSKKEIN  ,0 ),0)) "
                             mstrSQL_Item = mstrSQL_Item & "  +SUM(DECODE (A.KUBN ,23 ,NVL(A.TSKKEIN  ,0 ),0)) "
@@ -214,6 +215,7 @@ Partial Public Class mFrm買掛売掛明細
                             mstrSQL_Item = mstrSQL_Item & "  +SUM(DECODE (A.KUBN ,2 ,NVL(A.TKKEIN  ,0 ),0)) "
                             mstrSQL_Item = mstrSQL_Item & "  +SUM(DECODE (A.KUBN ,2 ,NVL(A.TAXKKIN ,0 ),0)) "
                             mstrSQL_Item = mstrSQL_Item & "  +SUM(DECODE (A.KUBN ,3 ,NVL(A.TKKEIN  ,0 ),0)) "
+                            mstrSQL_Item = mstrSQL_Item & "  +SUM(DECODE (A.KUBN ,3 ,NVL(A.TAXKKIN ,0 ),0)) "
                             mstrSQL_Item = mstrSQL_Item & "  +SUM(DECODE (A.KUBN ,20,NVL(A.TAXKKIN ,0 ),0)) "
                             mstrSQL_Item = mstrSQL_Item & "  +SUM(DECODE (A.KUBN ,21 ,NVL(A.TKKEIN  ,0 ),0)) "
                             mstrSQL_Item = mstrSQL_Item & "  +SUM(DECODE (A.KUBN ,23 ,NVL(A.TKKEIN  ,0 ),0)) "

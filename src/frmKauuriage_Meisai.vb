@@ -55,7 +55,7 @@ Partial Public Class mFrm買掛売掛明細
         ' Z is added to the FROM list only by subUR合計KAURKAN_ADD below, so that call must stay in
         ' this method. B is looked up by Z.ZCD, the mapped KAURKAN code, not by A.KYAKU. The (+)
         ' keeps slips whose code has no KMF row.
-        mstrSQL_Where = mstrSQL_Where & "  AND  Z.ZCD" & "    = B.CCD(+)"
+        mstrSQL_Where = mstrSQL_Where & "  AND  Z.ZCD" & "    = B.CD(+)"
         mstrSQL_Group = "" 'コード類名称/ヒント項目
 
         Call subTable_Chk_Clear() '前処理
@@ -363,9 +363,9 @@ Partial Public Class mFrm買掛売掛明細
     Private Sub subUR合計KAURKAN_ADD_A2()
         mstrSQL_From = mstrSQL_From & " INNER JOIN ( "
         ' Y.CD is compared with A.KYAKU directly, without the UOYACD mapping used by
-        ' subUR合計KAURKAN_ADD_A. Z is not grouped either, so each KAURKAN row with the same code
-        ' repeats the customer's slips.
-        mstrSQL_From = mstrSQL_From & " SELECT Y.CD as ZKYAKU "
+        ' subUR合計KAURKAN_ADD_A. DISTINCT keeps one Z row per code, so a customer's several
+        ' KAURKAN rows do not repeat its slips.
+        mstrSQL_From = mstrSQL_From & " SELECT DISTINCT Y.CD as ZKYAKU "
         mstrSQL_From = mstrSQL_From & " FROM KAURKAN Y "
         mstrSQL_From = mstrSQL_From & " WHERE Y.KAISYA = " & gintIni会社
         mstrSQL_From = mstrSQL_From & "   AND Y.TENPO  = " & gintIni店舗
@@ -570,7 +570,7 @@ Partial Public Class mFrm買掛売掛明細
         '日付についてKAURKANを見ない
         '締日が特定の日付と一致する時
         mstrSQL_From = mstrSQL_From & " INNER JOIN ( "
-        mstrSQL_From = mstrSQL_From & " SELECT Y.CD as ZKYAKU FROM KAURKAN Y  "
+        mstrSQL_From = mstrSQL_From & " SELECT DISTINCT Y.CD as ZKYAKU FROM KAURKAN Y  "
         mstrSQL_From = mstrSQL_From & " WHERE Y.KAISYA = " & gintIni会社
         mstrSQL_From = mstrSQL_From & "   AND Y.TENPO  = " & gintIni店舗
         mstrSQL_From = mstrSQL_From & "   AND Y.TNMTNO = " & gintIni端末 & " ) Z"

@@ -148,6 +148,7 @@ Partial Public Class mFrm買掛売掛明細
         Else
             mstrSQL_Where = mstrSQL_Where & "  AND 3        = B.DKUBN "
         End If
+        mstrSQL_Where = mstrSQL_Where & "  AND A.TENPO  = Z.ZTENPO "
         mstrSQL_Group = ""
 
         subTable_Chk_Clear()
@@ -892,9 +893,10 @@ Partial Public Class mFrm買掛売掛明細
             End If
         End With
         ' Grouping leaves one Z row per customer code and shop code. A join of A on TENPO and
-        ' KYAKU therefore meets at most one Z row.
+        ' KYAKU therefore meets at most one Z row; KYAKU is tied here, TENPO by each caller.
         mstrSQL_From = mstrSQL_From & " GROUP BY X.WCD , X.VCD "
         mstrSQL_From = mstrSQL_From & "  ) Z "
+        mstrSQL_Where = mstrSQL_Where & "  AND  A.KYAKU = Z.ZKYAKU "
 
 
     End Sub

@@ -54,6 +54,18 @@ Public Class PayablesTests
                      "GSIIRE=102 K_KURI_KURI=300 K_ZZAN_KURI=275 K_MEISAI_SIIRE=500 K_MEISAI_HENPIN=0 K_MEISAI_TAX=45 K_MEISAI_HARAI=0" & vbLf &
                      "GSIIRE=101 K_KURI_KURI=1500 K_ZZAN_KURI=0 K_MEISAI_SIIRE=2800 K_MEISAI_HENPIN=-300 K_MEISAI_TAX=250 K_MEISAI_HARAI=1500",
                      Dump(frm.gudtOutTable_1, "GSIIRE", "K_KURI_KURI", "K_ZZAN_KURI", "K_MEISAI_SIIRE", "K_MEISAI_HENPIN", "K_MEISAI_TAX", "K_MEISAI_HARAI"))
+
+        ' A KUBN 3 slip's tax counts in the balance as in the tax column. A first group item that adds
+        ' no column (4, the customer) leaves no stray comma.
+        Using cnn = db.Connect()
+            TestDb.Exec(cnn, "INSERT INTO SITZT (KAISYA, TENPO, DDATE, SIIRE, KUBN, TKKEIN, TAXKKIN, DELDATE) VALUES (1, 1, 20260116, 103, 3, 100, 10, 0)")
+        End Using
+        Dim balance = Run(Sub(f)
+                              Ask(f, {4, 3}, {2}, {1, 4})
+                              February(f)
+                          End Sub)
+        Assert.Equal("GSIIRE=102 K_ZZAN_KURI=275 K_ZZAN_TAX=25" & vbLf & "GSIIRE=103 K_ZZAN_KURI=1100 K_ZZAN_TAX=100",
+                     Dump(balance.gudtOutTable_1, "GSIIRE", "K_ZZAN_KURI", "K_ZZAN_TAX"))
     End Sub
 
     <Fact>
@@ -94,6 +106,13 @@ Public Class PayablesTests
                      "GTENPO=1 GSIIRE=103 KA_KURI_KURI=0 KA_ZZAN_KURI=990 KA_MEISAI_SIIRE=600 KA_MEISAI_HENPIN=0 KA_MEISAI_TAX=60" & vbLf &
                      "GTENPO=2 GSIIRE=101 KA_KURI_KURI=500 KA_ZZAN_KURI=0 KA_MEISAI_SIIRE=800 KA_MEISAI_HENPIN=0 KA_MEISAI_TAX=80",
                      Dump(frm.gudtOutTable_1, "GTENPO", "GSIIRE", "KA_KURI_KURI", "KA_ZZAN_KURI", "KA_MEISAI_SIIRE", "KA_MEISAI_HENPIN", "KA_MEISAI_TAX"))
+
+        ' A first group item that adds no column (4, the customer) leaves no stray comma.
+        Dim customerFirst = Run(Sub(f)
+                                    PrepareKaurkan(f, db, 20260228)
+                                    Ask(f, {4, 3}, {31}, {1})
+                                End Sub)
+        Assert.Equal("GSIIRE=101 KA_KURI_KURI=1500" & vbLf & "GSIIRE=102 KA_KURI_KURI=300", Dump(customerFirst.gudtOutTable_1, "GSIIRE", "KA_KURI_KURI"))
     End Sub
 
     <Fact>

@@ -5,6 +5,7 @@ Public Class ReceivablesTests
 
     ' Customers 1, 2 and 4 stand alone; 3 has parent 1. Card codes are 1000 + CD.
     ' KUBN 0 / DKUBN 100 rows are carry-forwards, DKUBN 3 slips, DKUBN 0 tax rows, DKUBN 101 slip tax lines.
+    ' Slip 20's line is older than its store's carry-forward, so no balance counts it.
     Friend Shared ReadOnly Data() As String = {
         "INSERT INTO TENPO (KAISYA, CD) VALUES (1, 1), (1, 2)",
         "INSERT INTO KMF (KAISYA, CD, CCD, UOYACD, KAKFLG, NM) VALUES (1, 1, 1001, 0, 0, 'ALPHA'), (1, 2, 1002, 0, 0, 'BETA'), " &
@@ -33,7 +34,8 @@ Public Class ReceivablesTests
         "(1, 1, 20260205, 1, 1, 1, 0, 1, 0, 1, 2000, 2, 4901)," &
         "(1, 1, 20260205, 1, 1, 2, 0, 1, 0, 1, 1000, 1, 0)," &
         "(1, 1, 20260206, 1, 2, 1, 0, 2, 0, 1, -500, -1, 0)," &
-        "(1, 1, 20260115, 1, 9, 1, 0, 1, 0, 3, 400, 4, 0)",
+        "(1, 1, 20260115, 1, 9, 1, 0, 1, 0, 3, 400, 4, 0)," &
+        "(1, 1, 20260120, 1, 20, 1, 0, 1, 0, 1, 999, 1, 0)",
         "INSERT INTO SYOHN (KAISYA, TENPO, CD, NM) VALUES (1, 0, 4901, 'COMMON'), (1, 1, 4901, 'STORE1')"}
 
     ''' <summary>February, customers by card code 1001 to 1002 (CD 1 and 2, and 3 through its parent).</summary>
@@ -107,6 +109,18 @@ Public Class ReceivablesTests
                      "GKAYKU=3 UR_KURI_KURI=0 UR_ZZAN_KURI=0 UR_MEISAI_URI=0 UR_MEISAI_HENPIN=0 UR_MEISAI_NYUKIN=0 UR_ZAN_A_KURI=0 UR_URTZT_A_KURI=0 UR_URTZT_A_HARAI=700 UR_URTZT_B_KURI=0 UR_TAX_TAX=0",
                      Dump(frm.gudtOutTable_1, "GKAYKU", "UR_KURI_KURI", "UR_ZZAN_KURI", "UR_MEISAI_URI", "UR_MEISAI_HENPIN", "UR_MEISAI_NYUKIN",
                           "UR_ZAN_A_KURI", "UR_URTZT_A_KURI", "UR_URTZT_A_HARAI", "UR_URTZT_B_KURI", "UR_TAX_TAX"))
+        ' Names come from KMF by customer code, not by card code.
+        Assert.Equal("GKAYKU=1 KYAKUNM=ALPHA|GKAYKU=2 KYAKUNM=BETA|GKAYKU=3 KYAKUNM=", Dump(frm.gudtOutTable_1, "GKAYKU", "KYAKUNM").Replace(vbLf, "|"))
+
+        ' A first group item that adds no column (11, the customer class) leaves no stray comma.
+        For Each item As Integer In {51, 55, 13}
+            Dim classFirst = Run(Sub(f)
+                                     PrepareKaurkan(f, db)
+                                     Ask(f, {11, 4}, {item}, {1, 7})
+                                     February(f)
+                                 End Sub)
+            Assert.Equal(If(item = 13, "GKAYKU=1|GKAYKU=2|GKAYKU=3", "GKAYKU=1|GKAYKU=2"), Dump(classFirst.gudtOutTable_1, "GKAYKU").Replace(vbLf, "|"))
+        Next
     End Sub
 
     <Fact>
@@ -135,6 +149,17 @@ Public Class ReceivablesTests
         Assert.Equal("GKAYKU=1 U_MEISAI_URI=3000 U_MEISAI_TAX=250" & vbLf & "GKAYKU=2 U_MEISAI_URI=1200 U_MEISAI_TAX=0" & vbLf &
                      "GKAYKU=3 U_MEISAI_URI=700 U_MEISAI_TAX=0", slips(Sub(f) f.gblnDkubn0_Get = True))
         Assert.Equal("GKAYKU=2 U_MEISAI_URI=1200 U_MEISAI_TAX=0", slips(Sub(f) Range(f, 4, 1002, 1002)))
+        ' With the customer flag off its range still filters, and every row counts once.
+        Dim unflagged = Run(Sub(f)
+                                Ask(f, {4}, {12, 13}, {1, 7})
+                                February(f)
+                                f.gPara基本(4).blnWhereFlag = False
+                                f.gPara基本(4).lngFrom = 0
+                                f.gPara基本(4).lngTo = 999999
+                            End Sub)
+        Assert.Equal("GKAYKU=1 U_ZZAN_KURI=0 U_MEISAI_URI=3000" & vbLf & "GKAYKU=2 U_ZZAN_KURI=600 U_MEISAI_URI=1200" & vbLf &
+                     "GKAYKU=3 U_ZZAN_KURI=400 U_MEISAI_URI=700" & vbLf & "GKAYKU=4 U_ZZAN_KURI=0 U_MEISAI_URI=8888",
+                     Dump(unflagged.gudtOutTable_1, "GKAYKU", "U_ZZAN_KURI", "U_MEISAI_URI"))
 
         ' SNAME 999/402 VALUE1 1 counts DKUBN 4 slips; 999/40 VALUE1 1 takes product names from store 0.
         Using cnn = db.Connect()
@@ -179,6 +204,16 @@ Public Class ReceivablesTests
                                       End Sub).gudtOutTable_1, "GKAYKU", "UR_MEISAI_URI")
         Assert.Equal("GKAYKU=1 UR_MEISAI_URI=3700", startOut(False))
         Assert.Equal("GKAYKU=1 UR_MEISAI_URI=700", startOut(True))
+
+        ' With the date switch off, a customer's KAURKAN rows for several stores count its rows once.
+        Dim dateOff = Run(Sub(f)
+                              PrepareKaurkan(f, db)
+                              Ask(f, {4}, {55, 56, 57}, {1, 6})
+                              Range(f, 1, 20260131, 20260228)
+                              f.gblnKAUTKAN_Date_OFF = True
+                          End Sub)
+        Assert.Equal("GKAYKU=1 UR_ZAN_A_KURI=5000 UR_URTZT_A_HARAI=2500 UR_URTZT_B_KURI=5000" & vbLf & "GKAYKU=2 UR_ZAN_A_KURI=0 UR_URTZT_A_HARAI=1200 UR_URTZT_B_KURI=0",
+                     Dump(dateOff.gudtOutTable_1, "GKAYKU", "UR_ZAN_A_KURI", "UR_URTZT_A_HARAI", "UR_URTZT_B_KURI"))
 
         ' gblnUseJUTZT reads the JUTZT lines (KUBN 11 for slip KUBN 1) and takes amounts from their URTZM line.
         Using cnn = db.Connect()
