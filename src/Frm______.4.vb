@@ -240,6 +240,8 @@ Partial Public Class mFrm買掛売掛明細
             If i_mintGroup = 0 Then
                 mstrSQL_Group = mstrSQL_Group & " GROUP BY  "
             Else
+                ' No comma goes before the first column that is emitted.
+                If mstrSQL_Group.EndsWith(" GROUP BY  ") Then GoTo JunpSaki
                 Select Case pintGet
                     Case 14 ' YMNK
                         mstrSQL_Head = mstrSQL_Head & " , "
@@ -253,9 +255,9 @@ Partial Public Class mFrm買掛売掛明細
                         GoTo JunpSaki
                 End Select
                 ' A comma is added for 1, 2, 4 to 6, 8 to 10 and 13. No comma is added for 3, 7 or
-                ' any other number above 10, since those emit no column, nor before the first column
-                ' that is emitted. A new column number needs a matching entry here.
-                If ((pintGet = 3) Or (pintGet = 7)) = True Or (pintGet <= C_ヒント Or pintGet = 13) = False Or mstrSQL_Group.EndsWith(" GROUP BY  ") Then
+                ' any other number above 10, since those emit no column. A new column number needs
+                ' a matching entry here.
+                If ((pintGet = 3) Or (pintGet = 7)) = True Or (pintGet <= C_ヒント Or pintGet = 13) = False Then
                 Else
                     mstrSQL_Head = mstrSQL_Head & " , "
                     mstrSQL_Group = mstrSQL_Group & " , "
