@@ -494,7 +494,7 @@ NEXT_LOOP:
                 End Select
 
                 ' On failure fncDATA_Get sets gblnCancel, so the check below ends the loop.
-                Dim ii As Integer = fncDATA_Get()
+                Call fncDATA_Get()
             End If
 
             ' Cancel is only seen between items. A query already running finishes first.
@@ -662,7 +662,6 @@ NEXT_LOOP:
 
     Public Function FncSQL_Write_Exec() As Boolean
 
-        Dim intRECORD_COUNT_ROW As Integer
         Try
 
             ' Runs inside mtrnOracle and does not commit; committing is left to the caller.
@@ -673,7 +672,7 @@ NEXT_LOOP:
                 .CommandText = Me.mstrSQL
             End With
 
-            intRECORD_COUNT_ROW = Me.gcmdMate.ExecuteNonQuery()
+            Me.gcmdMate.ExecuteNonQuery()
 
             FncSQL_Write_Exec = True
 
@@ -690,7 +689,6 @@ NEXT_LOOP:
 
     Public Function FncSQL_write_Exec_No(ByVal mcmdMATE As OracleCommand, ByVal strSQL As String) As Boolean
 
-        Dim intRECORD_COUNT_ROW As Integer
         Try
 
             With mcmdMATE
@@ -703,7 +701,7 @@ NEXT_LOOP:
             End With
 
             mcmdMATE.Transaction = Me.mtrnOracle
-            intRECORD_COUNT_ROW = mcmdMATE.ExecuteNonQuery()
+            mcmdMATE.ExecuteNonQuery()
 
             FncSQL_write_Exec_No = True
 

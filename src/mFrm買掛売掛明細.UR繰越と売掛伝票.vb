@@ -127,13 +127,13 @@ Partial Public Class mFrm買掛売掛明細
                         Case 2
                             If .lngFrom = .lngTo Then
                                 mstrSQL_Where = mstrSQL_Where _
-                                                & "  AND  A.TENPO = " & CStr(.lngFrom)
+                                                & "  AND  A.TENPO = " & .lngFrom
 
                             Else
                                 If .lngFrom = 0 And .lngTo >= 99999 Then
                                 Else
                                     mstrSQL_Where = mstrSQL_Where & "  AND  A.TENPO " _
-                                                    & " BETWEEN " & CStr(.lngFrom) & " AND " & CStr(.lngTo)
+                                                    & " BETWEEN " & .lngFrom & " AND " & .lngTo
                                 End If
                             End If
 
@@ -551,13 +551,13 @@ JunpSaki:
         With gPara基本(4)
             If .lngFrom = .lngTo Then
                 mstrSQL_From = mstrSQL_From _
-                                & "  AND DECODE(NVL(X.UOYACD,0),0,NVL(X.CD,0),NVL(X.UOYACD,0)) = " & CStr(.lngFrom)
+                                & "  AND DECODE(NVL(X.UOYACD,0),0,NVL(X.CD,0),NVL(X.UOYACD,0)) = " & .lngFrom
 
             Else
                 If .lngFrom = 0 And .lngTo >= 999999 Then
                 Else
                     mstrSQL_From = mstrSQL_From & "  AND DECODE(NVL(X.UOYACD,0),0,NVL(X.CD,0),NVL(X.UOYACD,0)) " _
-                                    & "BETWEEN " & CStr(.lngFrom) & " AND " & CStr(.lngTo)
+                                    & "BETWEEN " & .lngFrom & " AND " & .lngTo
                 End If
             End If
         End With
@@ -566,13 +566,13 @@ JunpSaki:
             If .blnWhereFlag = True Then
                 If .lngFrom = .lngTo Then
                     mstrSQL_From = mstrSQL_From _
-                                    & "  AND  X.KYAKUKUBN = " & CStr(.lngFrom)
+                                    & "  AND  X.KYAKUKUBN = " & .lngFrom
 
                 Else
                     If .lngFrom = 0 And .lngTo >= 99999 Then
                     Else
                         mstrSQL_From = mstrSQL_From & "  AND  X.KYAKUKUBN " _
-                                        & " BETWEEN " & CStr(.lngFrom) & " AND " & CStr(.lngTo)
+                                        & " BETWEEN " & .lngFrom & " AND " & .lngTo
                     End If
                 End If
             End If
@@ -669,25 +669,25 @@ JunpSaki:
                         Case 1
                             If .lngFrom = .lngTo Then
                                 mstrSQL_Where = mstrSQL_Where _
-                                                & "  AND  A.S_DATE = " & CStr(.lngFrom)
+                                                & "  AND  A.S_DATE = " & .lngFrom
 
                             Else
                                 If .lngFrom = 0 And .lngTo >= 99999999 Then
                                 Else
                                     mstrSQL_Where = mstrSQL_Where & "  AND  A.S_DATE" _
-                                                    & " BETWEEN " & CStr(.lngFrom) & " AND " & CStr(.lngTo)
+                                                    & " BETWEEN " & .lngFrom & " AND " & .lngTo
                                 End If
                             End If
                         Case 2
                             If .lngFrom = .lngTo Then
                                 mstrSQL_Where = mstrSQL_Where _
-                                                & "  AND  A.TENPO = " & CStr(.lngFrom)
+                                                & "  AND  A.TENPO = " & .lngFrom
 
                             Else
                                 If .lngFrom = 0 And .lngTo >= 99999 Then
                                 Else
                                     mstrSQL_Where = mstrSQL_Where & "  AND  A.TENPO" _
-                                                    & " BETWEEN " & CStr(.lngFrom) & " AND " & CStr(.lngTo)
+                                                    & " BETWEEN " & .lngFrom & " AND " & .lngTo
                                 End If
                             End If
                         Case 3

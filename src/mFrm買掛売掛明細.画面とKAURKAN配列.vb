@@ -131,7 +131,6 @@ Partial Public Class mFrm買掛売掛明細
         strSQL &= " WHEN MATCHED THEN UPDATE SET K.SIMEDATE = B.MAXSDATE"
 
         Try
-            Dim result As Integer
             Using cmd As OracleCommand = gcnnMate.CreateCommand
                 ' Runs inside mtrnOracle, so that transaction must already be started on gcnnMate
                 ' before this is called.
@@ -140,7 +139,7 @@ Partial Public Class mFrm買掛売掛明細
                 ' both sides always use the same company from the settings. The company is never
                 ' taken from an argument.
                 cmd.CommandText = String.Format(strSQL, gintIni会社, tenpo, tnmtno, sdate)
-                result = cmd.ExecuteNonQuery
+                cmd.ExecuteNonQuery()
             End Using
         Catch ex As Exception
             ' On any failure the whole transaction is rolled back and the SQL text is logged.
