@@ -15,8 +15,8 @@ End Enum
 ''' Indices into gParaヒント.
 ''' </summary>
 Public Enum eDenpyou
-    JyouTitle = 4
-    Muschk = 5
+    URTZM = 4
+    URTZT = 5
 End Enum
 
 ''' <summary>

@@ -356,9 +356,9 @@ Partial Public Class mFrm買掛売掛明細
             mstrSQL_Where = mstrSQL_Where & " AND Z.ZEDATE >= A.DDATE "
         Else
             '問い合わせの計上期間は日付Fromより大きい
-            mstrSQL_Where = mstrSQL_Where & " AND " & gPara基本(1).lngFrom & " <= A.DDATE "
+            mstrSQL_Where = mstrSQL_Where & " AND " & gPara基本(eKihon.Jtuki).lngFrom & " <= A.DDATE "
             'と日付Toより小さい
-            mstrSQL_Where = mstrSQL_Where & " AND " & gPara基本(1).lngTo & " >= A.DDATE "
+            mstrSQL_Where = mstrSQL_Where & " AND " & gPara基本(eKihon.Jtuki).lngTo & " >= A.DDATE "
         End If
 
     End Sub
@@ -560,12 +560,12 @@ Partial Public Class mFrm買掛売掛明細
             End If
         Else
             '問い合わせの計上期間は日付Fromより大きい
-            mstrSQL_Where = mstrSQL_Where & " AND " & gPara基本(1).lngFrom & " < A.DDATE "
+            mstrSQL_Where = mstrSQL_Where & " AND " & gPara基本(eKihon.Jtuki).lngFrom & " < A.DDATE "
             'と日付Toより小さい
             If gblnKAZanGetEDateIN = False Then
-                mstrSQL_Where = mstrSQL_Where & " AND " & gPara基本(1).lngTo & " > A.DDATE "
+                mstrSQL_Where = mstrSQL_Where & " AND " & gPara基本(eKihon.Jtuki).lngTo & " > A.DDATE "
             Else
-                mstrSQL_Where = mstrSQL_Where & " AND " & gPara基本(1).lngTo & " >= A.DDATE "
+                mstrSQL_Where = mstrSQL_Where & " AND " & gPara基本(eKihon.Jtuki).lngTo & " >= A.DDATE "
             End If
         End If
 

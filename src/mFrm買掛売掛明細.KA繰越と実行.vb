@@ -269,7 +269,7 @@ Partial Public Class mFrm買掛売掛明細
         If gblnKAUTKAN_Date_OFF = False Then
             Me.mstrSQL_Where = Me.mstrSQL_Where & " AND Z.ZSIMEDATE = A.DDATE "
         Else
-            Me.mstrSQL_Where = Me.mstrSQL_Where & " AND " & Me.gPara基本(1).lngFrom & " = A.DDATE "
+            Me.mstrSQL_Where = Me.mstrSQL_Where & " AND " & Me.gPara基本(eKihon.Jtuki).lngFrom & " = A.DDATE "
         End If
 
     End Sub
@@ -290,7 +290,7 @@ Partial Public Class mFrm買掛売掛明細
                 Me.mstrSQL_Group = Me.mstrSQL_Group & " GROUP BY  "
             Else
                 '顧客はずす
-                If intBUF = 4 Or intBUF = 11 Or intBUF > C_顧客 Then
+                If intBUF = eKihon.Kyaku Or intBUF = eKihon.km客区分 Or intBUF > C_顧客 Then
                     GoTo NEXT_LOOP
                 ElseIf Not Me.mstrSQL_Group.EndsWith(" GROUP BY  ") Then
                     Me.mstrSQL_Head = Me.mstrSQL_Head & " , "

@@ -29,7 +29,7 @@ Partial Public Class mFrm買掛売掛明細
         ' Every item added later starts with " , ", so the 得意先 expression from gParaヒント(5) must
         ' supply the first column.
         mstrSQL_Head = " SELECT "
-        mstrSQL_Head = mstrSQL_Head & gParaヒント(5).strHinto & "" '得意先
+        mstrSQL_Head = mstrSQL_Head & gParaヒント(eDenpyou.URTZT).strHinto & "" '得意先
         mstrSQL_Item = "" 'コード類名称/ヒント項目
         mstrSQL_From = " FROM  URTZT A , KMF B "
         mstrSQL_Where = " WHERE A.KAISYA = " & gintIni会社 & " AND A.DELDATE = 0 "
@@ -109,8 +109,8 @@ Partial Public Class mFrm買掛売掛明細
         Else
             ' The 締日 range from gPara基本(1) replaces the KAURKAN dates, and both ends are
             ' inclusive.
-            mstrSQL_Where = mstrSQL_Where & " AND " & gPara基本(1).lngFrom & " <= A.S_DATE " '締日
-            mstrSQL_Where = mstrSQL_Where & " AND " & gPara基本(1).lngTo & " >= A.S_DATE " '締日
+            mstrSQL_Where = mstrSQL_Where & " AND " & gPara基本(eKihon.Jtuki).lngFrom & " <= A.S_DATE " '締日
+            mstrSQL_Where = mstrSQL_Where & " AND " & gPara基本(eKihon.Jtuki).lngTo & " >= A.S_DATE " '締日
         End If
     End Sub
 
@@ -294,7 +294,7 @@ Partial Public Class mFrm買掛売掛明細
 
         mstrSQL = ""
         mstrSQL_Head = " SELECT "
-        mstrSQL_Head = mstrSQL_Head & gParaヒント(5).strHinto & "" '得意先
+        mstrSQL_Head = mstrSQL_Head & gParaヒント(eDenpyou.URTZT).strHinto & "" '得意先
         mstrSQL_Item = "" 'コード類名称/ヒント項目
         mstrSQL_From = " FROM  URTZT A "
         mstrSQL_Where = " WHERE A.KAISYA = " & gintIni会社 & " AND A.DELDATE = 0 "
@@ -374,8 +374,8 @@ Partial Public Class mFrm買掛売掛明細
         mstrSQL_From = mstrSQL_From & "  ON ( Z.ZKYAKU" & "    =  A.KYAKU ) "
         ' The lower bound is exclusive here. In subUR合計KAURKAN_ADD a slip dated exactly lngFrom is
         ' included.
-        mstrSQL_Where = mstrSQL_Where & " AND A.S_DATE > " & gPara基本(1).lngFrom '締日
-        mstrSQL_Where = mstrSQL_Where & " AND A.S_DATE <=" & gPara基本(1).lngTo '締日
+        mstrSQL_Where = mstrSQL_Where & " AND A.S_DATE > " & gPara基本(eKihon.Jtuki).lngFrom '締日
+        mstrSQL_Where = mstrSQL_Where & " AND A.S_DATE <=" & gPara基本(eKihon.Jtuki).lngTo '締日
     End Sub
 
     Private Sub subUR合計KAURKAN_ADD_A3()
@@ -521,7 +521,7 @@ Partial Public Class mFrm買掛売掛明細
 
         mstrSQL = ""
         mstrSQL_Head = " SELECT "
-        mstrSQL_Head = mstrSQL_Head & gParaヒント(5).strHinto '得意先
+        mstrSQL_Head = mstrSQL_Head & gParaヒント(eDenpyou.URTZT).strHinto '得意先
         mstrSQL_Item = "" 'コード類名称/ヒント項目
         mstrSQL_From = " FROM  URTZT A "
         mstrSQL_Where = " WHERE A.KAISYA = " & gintIni会社 & " AND A.DELDATE = 0 "
@@ -577,7 +577,7 @@ Partial Public Class mFrm買掛売掛明細
         mstrSQL_From = mstrSQL_From & "  ON ( Z.ZKYAKU" & "  = A.KYAKU ) "
         ' Only lngFrom is used, and lngTo is ignored. A slip must be dated exactly on lngFrom to
         ' be read.
-        mstrSQL_Where = mstrSQL_Where & " AND A.S_DATE" & "= " & gPara基本(1).lngFrom '締日
+        mstrSQL_Where = mstrSQL_Where & " AND A.S_DATE" & "= " & gPara基本(eKihon.Jtuki).lngFrom '締日
     End Sub
     Private Sub subUR合計KAURKAN_ADD_B3()
         mstrSQL_From = mstrSQL_From & " INNER JOIN ( "

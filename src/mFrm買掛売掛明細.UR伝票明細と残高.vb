@@ -10,7 +10,7 @@ Partial Public Class mFrm買掛売掛明細
         mstrSQL_Head = " SELECT "
         ' Every item appended to mstrSQL_Item starts with a comma, so the select list needs a
         ' column ahead of them.
-        mstrSQL_Head = mstrSQL_Head & gParaヒント(5).strHinto
+        mstrSQL_Head = mstrSQL_Head & gParaヒント(eDenpyou.URTZT).strHinto
         mstrSQL_Item = ""
         ' A holds the DKUBN 101 rows and B the slip header of the same slip. A row of A is summed
         ' only when its slip has a B row of type 3, or 3 or 4.
@@ -93,7 +93,7 @@ Partial Public Class mFrm買掛売掛明細
 
         '作成するSQL文の基本的な部分を決定する。
         mstrSQL_Head = " SELECT "
-        mstrSQL_Head = mstrSQL_Head & gParaヒント(4).strHinto
+        mstrSQL_Head = mstrSQL_Head & gParaヒント(eDenpyou.URTZM).strHinto
         mstrSQL_Item = ""
 
         '"URTZT" と結合するテーブル名を指定する
@@ -196,8 +196,8 @@ Partial Public Class mFrm買掛売掛明細
             mstrSQL_Where = mstrSQL_Where & " AND Z.ZEDATE >= A.S_DATE "
         Else                                    '期間外処理を行わない:１．処理を行わない
             ' Both ends are inclusive here: From 100 and To 130 take S_DATE 100 through 130.
-            mstrSQL_Where = mstrSQL_Where & " AND " & gPara基本(1).lngFrom & " <= A.S_DATE "
-            mstrSQL_Where = mstrSQL_Where & " AND " & gPara基本(1).lngTo & " >= A.S_DATE "
+            mstrSQL_Where = mstrSQL_Where & " AND " & gPara基本(eKihon.Jtuki).lngFrom & " <= A.S_DATE "
+            mstrSQL_Where = mstrSQL_Where & " AND " & gPara基本(eKihon.Jtuki).lngTo & " >= A.S_DATE "
         End If
 
     End Sub
@@ -316,7 +316,7 @@ Partial Public Class mFrm買掛売掛明細
 
         '作成するSQL文の基本的な部分を決定する。
         mstrSQL_Head = " SELECT "
-        mstrSQL_Head = mstrSQL_Head & gParaヒント(4).strHinto
+        mstrSQL_Head = mstrSQL_Head & gParaヒント(eDenpyou.URTZM).strHinto
         'WHERE句'作成
 
         '会社
@@ -458,8 +458,8 @@ Partial Public Class mFrm買掛売掛明細
         mstrSQL_From = mstrSQL_From & "  ON ( Z.ZKYAKU    =  A.KYAKU ) " '00/10/13 UR クリック時取得可へ
         ' From is exclusive and To is inclusive here: From 100 and To 130 take S_DATE 101 through
         ' 130.
-        mstrSQL_Where = mstrSQL_Where & " AND A.S_DATE > " & gPara基本(1).lngFrom
-        mstrSQL_Where = mstrSQL_Where & " AND A.S_DATE <=" & gPara基本(1).lngTo
+        mstrSQL_Where = mstrSQL_Where & " AND A.S_DATE > " & gPara基本(eKihon.Jtuki).lngFrom
+        mstrSQL_Where = mstrSQL_Where & " AND A.S_DATE <=" & gPara基本(eKihon.Jtuki).lngTo
 
     End Sub
 
@@ -604,7 +604,7 @@ Partial Public Class mFrm買掛売掛明細
 
         '作成するSQL文の基本的な部分を決定する。
         mstrSQL_Head = " SELECT "
-        mstrSQL_Head = mstrSQL_Head & gParaヒント(5).strHinto
+        mstrSQL_Head = mstrSQL_Head & gParaヒント(eDenpyou.URTZT).strHinto
         mstrSQL_Item = ""
         mstrSQL_From = " FROM  URTZT A , KMF B "
         mstrSQL_Where = " WHERE A.KAISYA = " & gintIni会社 & " AND A.DELDATE = 0 "
@@ -691,11 +691,11 @@ Partial Public Class mFrm買掛売掛明細
             End If
         Else
             '期間外処理を行わない
-            mstrSQL_Where = mstrSQL_Where & " AND " & gPara基本(1).lngFrom & " < A.S_DATE "
+            mstrSQL_Where = mstrSQL_Where & " AND " & gPara基本(eKihon.Jtuki).lngFrom & " < A.S_DATE "
             If gblnKAZanGetEDateIN = False Then
-                mstrSQL_Where = mstrSQL_Where & " AND " & gPara基本(1).lngTo & " > A.S_DATE "
+                mstrSQL_Where = mstrSQL_Where & " AND " & gPara基本(eKihon.Jtuki).lngTo & " > A.S_DATE "
             Else
-                mstrSQL_Where = mstrSQL_Where & " AND " & gPara基本(1).lngTo & " >= A.S_DATE "
+                mstrSQL_Where = mstrSQL_Where & " AND " & gPara基本(eKihon.Jtuki).lngTo & " >= A.S_DATE "
             End If
         End If
 

@@ -96,8 +96,8 @@ Partial Public Class mFrm買掛売掛明細
             i = i + 1
         Loop Until i > C_明細
 
-        If gPara明細(1).blnGetFlag = True Then
-            str項目名 = str項目 & mstr明細(1)
+        If gPara明細(eMeisai.Jo).blnGetFlag = True Then
+            str項目名 = str項目 & mstr明細(eMeisai.Jo)
         End If
 
     End Sub
@@ -158,7 +158,7 @@ Partial Public Class mFrm買掛売掛明細
     Private Sub subUR繰越残高を取得(ByVal int取得 As Integer)
         mstrSQL = ""
         mstrSQL_Head = " SELECT "
-        mstrSQL_Head = mstrSQL_Head & gParaヒント(5).strHinto
+        mstrSQL_Head = mstrSQL_Head & gParaヒント(eDenpyou.URTZT).strHinto
         mstrSQL_Item = ""
         mstrSQL_From = " FROM  URTZT A , KMF B "
 
@@ -220,7 +220,7 @@ Partial Public Class mFrm買掛売掛明細
         If gblnKAUTKAN_Date_OFF = False Then
             mstrSQL_Where = mstrSQL_Where & " AND Z.ZSIMEDATE = A.S_DATE "
         Else
-            mstrSQL_Where = mstrSQL_Where & " AND " & gPara基本(1).lngFrom & " = A.S_DATE "
+            mstrSQL_Where = mstrSQL_Where & " AND " & gPara基本(eKihon.Jtuki).lngFrom & " = A.S_DATE "
         End If
 
     End Sub
@@ -330,7 +330,7 @@ JunpSaki:
     Private Sub subUR繰越残高_Aを取得(ByVal int取得 As Integer)
         mstrSQL = ""
         mstrSQL_Head = " SELECT "
-        mstrSQL_Head = mstrSQL_Head & gParaヒント(5).strHinto
+        mstrSQL_Head = mstrSQL_Head & gParaヒント(eDenpyou.URTZT).strHinto
         mstrSQL_Item = ""
         mstrSQL_From = " FROM  URTZT A "
 
@@ -385,7 +385,7 @@ JunpSaki:
         mstrSQL_From = mstrSQL_From & "   AND Y.TNMTNO = " & gintIni端末 & " ) Z"
 
         mstrSQL_From = mstrSQL_From & "  ON ( Z.ZKYAKU  = A.KYAKU ) "
-        mstrSQL_Where = mstrSQL_Where & " AND A.S_DATE= " & gPara基本(1).lngFrom
+        mstrSQL_Where = mstrSQL_Where & " AND A.S_DATE= " & gPara基本(eKihon.Jtuki).lngFrom
     End Sub
     ''' <summary>
     ''' Store is not part of this join, so balances from every store of a matched customer and close
@@ -479,8 +479,8 @@ JunpSaki:
         Dim str項目名 As String
         str項目 = mstr取得(int取得)
 
-        If gPara明細(1).blnGetFlag = True Then
-            str項目名 = str項目 & mstr明細(1)
+        If gPara明細(eMeisai.Jo).blnGetFlag = True Then
+            str項目名 = str項目 & mstr明細(eMeisai.Jo)
             mstrSQL_Item = mstrSQL_Item & " ,+SUM(Coalesce(A.DATA1 ,0 ))　AS " & str項目名
         End If
 
@@ -497,7 +497,7 @@ JunpSaki:
     Private Sub sub売掛の伝票合計を取得(ByVal int取得 As Integer)
         mstrSQL = ""
         mstrSQL_Head = " SELECT "
-        mstrSQL_Head = mstrSQL_Head & gParaヒント(5).strHinto
+        mstrSQL_Head = mstrSQL_Head & gParaヒント(eDenpyou.URTZT).strHinto
         mstrSQL_Item = ""
         mstrSQL_From = " FROM  URTZT A "
 
@@ -548,7 +548,7 @@ JunpSaki:
         ' The customer range applies whether or not its blnWhereFlag is set. A range of 0 to
         ' 999999 or more adds no filter. Choosing parent 100 also returns every customer whose
         ' UOYACD is 100.
-        With gPara基本(4)
+        With gPara基本(eKihon.Kyaku)
             If .lngFrom = .lngTo Then
                 mstrSQL_From = mstrSQL_From _
                                 & "  AND DECODE(NVL(X.UOYACD,0),0,NVL(X.CD,0),NVL(X.UOYACD,0)) = " & .lngFrom
@@ -562,7 +562,7 @@ JunpSaki:
             End If
         End With
 
-        With gPara基本(11)
+        With gPara基本(eKihon.km客区分)
             If .blnWhereFlag = True Then
                 If .lngFrom = .lngTo Then
                     mstrSQL_From = mstrSQL_From _
@@ -714,7 +714,7 @@ JunpSaki:
     Private Sub sub売掛の伝票明細を取得(ByVal int取得 As Integer)
         mstrSQL = ""
         mstrSQL_Head = " SELECT "
-        mstrSQL_Head = mstrSQL_Head & gParaヒント(4).strHinto
+        mstrSQL_Head = mstrSQL_Head & gParaヒント(eDenpyou.URTZM).strHinto
         mstrSQL_Item = ""
         mstrSQL_From = " FROM  URTZM A , URTZT B "
 

@@ -276,7 +276,7 @@ Partial Public Class mFrm買掛売掛明細
         Dim i As Integer
 
         ' Five sort slots, matching the loop in subDtb_Key.
-        For i = 1 To 5
+        For i = 1 To C_ソート
             gParaソート(i).blnSort_Flag = False
             gParaソート(i).strSort_Name = ""
             gParaソート(i).intSort_Type = 0
@@ -310,7 +310,7 @@ Partial Public Class mFrm買掛売掛明細
 
         ' Only the range of 基本 item 4 is converted, and only when its where flag is set; From and
         ' To are replaced by the CD values found for the given CCD codes.
-        With gPara基本(4)
+        With gPara基本(eKihon.Kyaku)
             If .blnWhereFlag = False Then
                 Exit Sub
             End If
@@ -332,7 +332,7 @@ Partial Public Class mFrm買掛売掛明細
             lng終了コード = .mudtKMF(0).mlngCD
         End With
 
-        With gPara基本(4)
+        With gPara基本(eKihon.Kyaku)
             .lngFrom = lng開始コード
             .lngTo = lng終了コード
         End With
@@ -364,7 +364,7 @@ Partial Public Class mFrm買掛売掛明細
         strSORT = "" 'データテーブルソート順初期化
 
         'ソートフラグが立っていたらデータテーブルにソート項目設定
-        For lngSort = 1 To 5
+        For lngSort = 1 To C_ソート
             If gParaソート(lngSort).blnSort_Flag = True Then
                 strSORT = strSORT + gParaソート(lngSort).strSort_Name
                 If gParaソート(lngSort).intSort_Type = 1 Then
@@ -828,8 +828,8 @@ Partial Public Class mFrm買掛売掛明細
             mstrSQL_Where = mstrSQL_Where & " AND Z.ZSDATE <= A.DDATE "
             mstrSQL_Where = mstrSQL_Where & " AND Z.ZEDATE >= A.DDATE "
         Else
-            mstrSQL_Where = mstrSQL_Where & " AND " & gPara基本(1).lngFrom & " <= A.DDATE "
-            mstrSQL_Where = mstrSQL_Where & " AND " & gPara基本(1).lngTo & " >= A.DDATE "
+            mstrSQL_Where = mstrSQL_Where & " AND " & gPara基本(eKihon.Jtuki).lngFrom & " <= A.DDATE "
+            mstrSQL_Where = mstrSQL_Where & " AND " & gPara基本(eKihon.Jtuki).lngTo & " >= A.DDATE "
         End If
 
     End Sub

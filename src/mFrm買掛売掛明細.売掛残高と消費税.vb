@@ -126,7 +126,7 @@ Partial Public Class mFrm買掛売掛明細
         ' Whatever gParaヒント holds is placed straight after SELECT and before any column, so it has
         ' to be valid in that position.
         mstrSQL_Head = " SELECT "
-        mstrSQL_Head = mstrSQL_Head & gParaヒント(eDenpyou.JyouTitle).strHinto
+        mstrSQL_Head = mstrSQL_Head & gParaヒント(eDenpyou.URTZM).strHinto
         mstrSQL_Item = ""
         ' A holds URTZM lines and B the URTZT headers. They are joined on the full key below, so a
         ' line is kept only when its header passes the DKUBN test.
@@ -189,7 +189,7 @@ Partial Public Class mFrm買掛売掛明細
         ' 初期化
         mstrSQL = ""
         mstrSQL_Head = " SELECT "
-        mstrSQL_Head = mstrSQL_Head & gParaヒント(eDenpyou.Muschk).strHinto
+        mstrSQL_Head = mstrSQL_Head & gParaヒント(eDenpyou.URTZT).strHinto
         mstrSQL_Item = ""
         mstrSQL_From = " FROM  URTZT A "
         mstrSQL_Where = " WHERE A.KAISYA = " & gintIni会社 & " AND A.DELDATE = 0 "                 ' 基本部診断
@@ -232,7 +232,7 @@ Partial Public Class mFrm買掛売掛明細
         ' 初期化
         mstrSQL = ""
         mstrSQL_Head = " SELECT "
-        mstrSQL_Head = mstrSQL_Head & gParaヒント(eDenpyou.Muschk).strHinto
+        mstrSQL_Head = mstrSQL_Head & gParaヒント(eDenpyou.URTZT).strHinto
 
         mstrSQL_Item = ""
         mstrSQL_From = " FROM  URTZT A "
@@ -386,7 +386,7 @@ Partial Public Class mFrm買掛売掛明細
         ' 初期化
         mstrSQL = ""
         mstrSQL_Head = " SELECT "
-        mstrSQL_Head = mstrSQL_Head & gParaヒント(eDenpyou.Muschk).strHinto
+        mstrSQL_Head = mstrSQL_Head & gParaヒント(eDenpyou.URTZT).strHinto
         mstrSQL_Item = ""
         mstrSQL_From = " FROM  URTZT A "
         mstrSQL_Where = " WHERE A.KAISYA = " & gintIni会社 & " AND A.DELDATE = 0 "                 ' 基本部診断
@@ -584,7 +584,7 @@ Partial Public Class mFrm買掛売掛明細
         ' 初期化
         mstrSQL = ""
         mstrSQL_Head = " SELECT "
-        mstrSQL_Head = mstrSQL_Head & gParaヒント(eDenpyou.Muschk).strHinto
+        mstrSQL_Head = mstrSQL_Head & gParaヒント(eDenpyou.URTZT).strHinto
         mstrSQL_Item = ""
         mstrSQL_From = " FROM  URTZT A "
         mstrSQL_Where = " WHERE A.KAISYA = " & gintIni会社 & " AND A.DELDATE = 0 "                 ' 基本部診断
@@ -624,7 +624,7 @@ Partial Public Class mFrm買掛売掛明細
         ' 初期化
         mstrSQL = ""
         mstrSQL_Head = " SELECT "
-        mstrSQL_Head = mstrSQL_Head & gParaヒント(eDenpyou.Muschk).strHinto
+        mstrSQL_Head = mstrSQL_Head & gParaヒント(eDenpyou.URTZT).strHinto
         mstrSQL_Item = ""
         mstrSQL_From = " FROM  URTZT A "
         mstrSQL_Where = " WHERE A.KAISYA = " & gintIni会社 & " AND A.DELDATE = 0 "                 ' 基本部診断
@@ -758,7 +758,7 @@ Partial Public Class mFrm買掛売掛明細
         ' 初期化
         mstrSQL = ""
         mstrSQL_Head = " SELECT "
-        mstrSQL_Head = mstrSQL_Head & gParaヒント(eDenpyou.Muschk).strHinto
+        mstrSQL_Head = mstrSQL_Head & gParaヒント(eDenpyou.URTZT).strHinto
         mstrSQL_Item = ""
         mstrSQL_From = " FROM  URTZT A "
         ' Besides company and deletion, this query reads only KUBN 0, DKUBN 100 rows. These are

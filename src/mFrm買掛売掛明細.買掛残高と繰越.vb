@@ -368,7 +368,7 @@ Partial Public Class mFrm買掛売掛明細
         mstrSQL_From = mstrSQL_From & "            WHERE M.KAISYA = " & gintIni会社 & " AND M.DELDATE = 0 "
         mstrSQL_From = mstrSQL_From & "              AND M.KUBN = 0 "
         ' The start date is read from item 1 even when its WHERE flag is off.
-        mstrSQL_From = mstrSQL_From & "              AND M.DDATE < " & gPara基本(1).lngFrom
+        mstrSQL_From = mstrSQL_From & "              AND M.DDATE < " & gPara基本(eKihon.Jtuki).lngFrom
         mstrSQL_From = mstrSQL_From & "            GROUP BY M.SIIRE , M.TENPO  ) N"
         ' The (+) marks make N an outer join, so every supplier and store pair in X stays even
         ' with no carry-forward row before the start date. NVL then gives ZDDATE 0, and the
@@ -376,7 +376,7 @@ Partial Public Class mFrm買掛売掛明細
         mstrSQL_From = mstrSQL_From & "         WHERE X.wCD = N.NSIIRE(+) "
         mstrSQL_From = mstrSQL_From & "           AND X.VCD = N.NTENPO(+) "
 
-        With gPara基本(2)
+        With gPara基本(eKihon.Tennum)
             If .blnWhereFlag = True Then
                 ' Equal bounds pick one store, and 0 to 99999 or more means all stores and
                 ' adds nothing. Otherwise BETWEEN is used, which matches nothing when From is
@@ -425,12 +425,12 @@ Partial Public Class mFrm買掛売掛明細
         mstrSQL_From = mstrSQL_From & "             FROM SITZT M "
         mstrSQL_From = mstrSQL_From & "            WHERE M.KAISYA = " & gintIni会社 & " AND M.DELDATE = 0 "
         mstrSQL_From = mstrSQL_From & "              AND M.KUBN = 0 "
-        mstrSQL_From = mstrSQL_From & "              AND M.DDATE < " & gPara基本(1).lngFrom
+        mstrSQL_From = mstrSQL_From & "              AND M.DDATE < " & gPara基本(eKihon.Jtuki).lngFrom
         mstrSQL_From = mstrSQL_From & "            GROUP BY M.CYOUAI , M.TENPO  ) N"
         mstrSQL_From = mstrSQL_From & "         WHERE X.WCYOUAI = N.NCYOUAI(+) "
         mstrSQL_From = mstrSQL_From & "           AND X.VCD = N.NTENPO(+) "
 
-        With gPara基本(2)
+        With gPara基本(eKihon.Tennum)
             If .blnWhereFlag = True Then
                 If .lngFrom = .lngTo Then
                     mstrSQL_From = mstrSQL_From & "  AND  X.VCD   = " & .lngFrom
@@ -459,8 +459,8 @@ Partial Public Class mFrm買掛売掛明細
         str2 = mstr取得(int取得)
         ' Only item 1 yields a carry-forward column. With it unflagged, no item column is
         ' added.
-        If gPara明細(1).blnGetFlag = True Then
-            Dim str新項目 As String = str2 & mstr明細(1)
+        If gPara明細(eMeisai.Jo).blnGetFlag = True Then
+            Dim str新項目 As String = str2 & mstr明細(eMeisai.Jo)
             mstrSQL_Item = mstrSQL_Item & " ,+SUM(NVL(A.ZAN ,0 ))　AS " & str新項目
         End If
     End Sub

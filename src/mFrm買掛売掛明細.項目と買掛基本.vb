@@ -58,7 +58,7 @@ Partial Public Class mFrm買掛売掛明細
    'Join -> Group Byの作成
    If intCnt = 0 Then
     mstrSQL_Group = mstrSQL_Group & " GROUP BY  "
-   ElseIf intNum = 4 Or intNum = 11 Or intNum > C_顧客 Or mstrSQL_Group.EndsWith(" GROUP BY  ") Then
+   ElseIf intNum = eKihon.Kyaku Or intNum = eKihon.km客区分 Or intNum > C_顧客 Or mstrSQL_Group.EndsWith(" GROUP BY  ") Then
    Else
     mstrSQL_Head = mstrSQL_Head & " , "
     mstrSQL_Group = mstrSQL_Group & " , "
