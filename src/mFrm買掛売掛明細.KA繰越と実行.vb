@@ -18,13 +18,13 @@ Partial Public Class mFrm買掛売掛明細
     Private Sub subKA残高_アイテム(ByVal int取得 As Integer)
 
         Dim intCnt As Integer
-        Dim strTM As String = Me.mstr取得(int取得)
+        Dim str親項目名 As String = Me.mstr取得(int取得)
 
         For intCnt = 1 To C_明細  '変更 '明細終わり迄 
             If gPara明細(intCnt).blnGetFlag = True Then
                 ' The alias joins the 取得 heading and the 明細 heading. The same 明細 item can then
                 ' appear under several 取得 items without clashing column names.
-                Dim strTSM As String = strTM & Me.mstr明細(intCnt)
+                Dim str項目名 As String = str親項目名 & Me.mstr明細(intCnt)
                 Select Case intCnt
                     Case 1
                         ' gblnBudumi selects the TSKKEIN/TAXSKKIN pair instead of TKKEIN/TAXKKIN.
@@ -53,7 +53,7 @@ Partial Public Class mFrm買掛売掛明細
                                                               "  -SUM(DECODE (A.KUBN ,36,NVL(A.SKEI   ,0 ),0)) " & _
                                                               "  -SUM(DECODE (A.KUBN ,37,NVL(A.SKEI   ,0 ),0)) " & _
                                                               "  -SUM(DECODE (A.KUBN ,38,NVL(A.SKEI   ,0 ),0)) " & _
-                                                              "  -SUM(DECODE (A.KUBN ,39,NVL(A.SKEI   ,0 ),0)) AS " & strTSM
+                                                              "  -SUM(DECODE (A.KUBN ,39,NVL(A.SKEI   ,0 ),0)) AS " & str項目名
                         Else
                             Me.mstrSQL_Item = Me.mstrSQL_Item & " ,+SUM(DECODE (A.KUBN ,1 ,NVL(A.TKKEIN  ,0 ),0)) " & _
                                                               "  +SUM(DECODE (A.KUBN ,1 ,NVL(A.TAXKKIN ,0 ),0)) " & _
@@ -74,26 +74,26 @@ Partial Public Class mFrm買掛売掛明細
                                                               "  -SUM(DECODE (A.KUBN ,36,NVL(A.SKEI   ,0 ),0)) " & _
                                                               "  -SUM(DECODE (A.KUBN ,37,NVL(A.SKEI   ,0 ),0)) " & _
                                                               "  -SUM(DECODE (A.KUBN ,38,NVL(A.SKEI   ,0 ),0)) " & _
-                                                              "  -SUM(DECODE (A.KUBN ,39,NVL(A.SKEI   ,0 ),0)) AS " & strTSM
+                                                              "  -SUM(DECODE (A.KUBN ,39,NVL(A.SKEI   ,0 ),0)) AS " & str項目名
                         End If
 
                     Case 2
                         If gblnBudumi = True Then
                             Me.mstrSQL_Item = Me.mstrSQL_Item & " ,+SUM(DECODE (A.KUBN ,1 ,NVL(A.TSKKEIN ,0 ),0))  " & _
-                                                             "  +SUM(DECODE (A.KUBN ,21 ,NVL(A.TSKKEIN  ,0 ),0)) AS " & strTSM
+                                                             "  +SUM(DECODE (A.KUBN ,21 ,NVL(A.TSKKEIN  ,0 ),0)) AS " & str項目名
                         Else
                             Me.mstrSQL_Item = Me.mstrSQL_Item & " ,+SUM(DECODE (A.KUBN ,1 ,NVL(A.TKKEIN ,0 ),0))  " & _
-                                                             "  +SUM(DECODE (A.KUBN ,21 ,NVL(A.TKKEIN  ,0 ),0)) AS " & strTSM
+                                                             "  +SUM(DECODE (A.KUBN ,21 ,NVL(A.TKKEIN  ,0 ),0)) AS " & str項目名
                         End If
                     Case 3
                         If gblnBudumi = True Then
                             Me.mstrSQL_Item = Me.mstrSQL_Item & " ,+SUM(DECODE (A.KUBN ,2 ,NVL(A.TSKKEIN ,0 ),0)) " & _
                                                              "  +SUM(DECODE (A.KUBN ,23 ,NVL(A.TSKKEIN  ,0 ),0)) " & _
-                                                             "  +SUM(DECODE (A.KUBN ,3 ,NVL(A.TSKKEIN ,0 ),0)) AS " & strTSM
+                                                             "  +SUM(DECODE (A.KUBN ,3 ,NVL(A.TSKKEIN ,0 ),0)) AS " & str項目名
                         Else
                             Me.mstrSQL_Item = Me.mstrSQL_Item & " ,+SUM(DECODE (A.KUBN ,2 ,NVL(A.TKKEIN ,0 ),0)) " & _
                                                              "  +SUM(DECODE (A.KUBN ,23 ,NVL(A.TKKEIN  ,0 ),0)) " & _
-                                                             "  +SUM(DECODE (A.KUBN ,3 ,NVL(A.TKKEIN ,0 ),0)) AS " & strTSM
+                                                             "  +SUM(DECODE (A.KUBN ,3 ,NVL(A.TKKEIN ,0 ),0)) AS " & str項目名
                         End If
                     Case 4
                         If gblnBudumi = True Then
@@ -101,13 +101,13 @@ Partial Public Class mFrm買掛売掛明細
                                                              "  +SUM(DECODE (A.KUBN ,2 ,NVL(A.TAXSKKIN ,0 ),0)) " & _
                                                              "  +SUM(DECODE (A.KUBN ,20,NVL(A.TAXSKKIN ,0 ),0)) " & _
                                                              "  +SUM(DECODE (A.KUBN ,29 ,NVL(A.TAXSKKIN ,0 ),0)) " & _
-                                                             "  +SUM(DECODE (A.KUBN ,3 ,NVL(A.TAXSKKIN ,0 ),0)) AS " & strTSM
+                                                             "  +SUM(DECODE (A.KUBN ,3 ,NVL(A.TAXSKKIN ,0 ),0)) AS " & str項目名
                         Else
                             Me.mstrSQL_Item = Me.mstrSQL_Item & " ,+SUM(DECODE (A.KUBN ,1 ,NVL(A.TAXKKIN ,0 ),0)) " & _
                                                              "  +SUM(DECODE (A.KUBN ,2 ,NVL(A.TAXKKIN ,0 ),0)) " & _
                                                              "  +SUM(DECODE (A.KUBN ,20,NVL(A.TAXKKIN ,0 ),0)) " & _
                                                              "  +SUM(DECODE (A.KUBN ,29 ,NVL(A.TAXKKIN ,0 ),0)) " & _
-                                                             "  +SUM(DECODE (A.KUBN ,3 ,NVL(A.TAXKKIN ,0 ),0)) AS " & strTSM
+                                                             "  +SUM(DECODE (A.KUBN ,3 ,NVL(A.TAXKKIN ,0 ),0)) AS " & str項目名
                         End If
                     ' Cases 5 and 7–14 add no column, even when their flag is set.
                     Case 5 ' 前回残高+仮払金ＫＯＩＮ
@@ -123,7 +123,7 @@ Partial Public Class mFrm買掛売掛明細
                                                           "  +SUM(DECODE (A.KUBN ,36,NVL(A.SKEI   ,0 ),0)) " & _
                                                           "  +SUM(DECODE (A.KUBN ,37,NVL(A.SKEI   ,0 ),0)) " & _
                                                           "  +SUM(DECODE (A.KUBN ,38,NVL(A.SKEI   ,0 ),0)) " & _
-                                                          "  +SUM(DECODE (A.KUBN ,39,NVL(A.SKEI   ,0 ),0)) AS " & strTSM
+                                                          "  +SUM(DECODE (A.KUBN ,39,NVL(A.SKEI   ,0 ),0)) AS " & str項目名
                     Case 7
                     Case 8
                     Case 9
@@ -136,12 +136,12 @@ Partial Public Class mFrm買掛売掛明細
                         If gblnBudumi = True Then
                             Me.mstrSQL_Item = Me.mstrSQL_Item & " ,+SUM(DECODE (A.KUBN ,1 ,NVL(A.SZEI_TAISYO_SK ,0 ),0)) " & _
                                                               "  +SUM(DECODE (A.KUBN ,2 ,NVL(A.SZEI_TAISYO_SK ,0 ),0)) " & _
-                                                              "  +SUM(DECODE (A.KUBN ,3 ,NVL(A.SZEI_TAISYO_SK ,0 ),0)) AS " & strTSM
+                                                              "  +SUM(DECODE (A.KUBN ,3 ,NVL(A.SZEI_TAISYO_SK ,0 ),0)) AS " & str項目名
 
                         Else
                             Me.mstrSQL_Item = Me.mstrSQL_Item & " ,+SUM(DECODE (A.KUBN ,1 ,NVL(A.SZEI_TAISYO_K ,0 ),0)) " & _
                                                               "  +SUM(DECODE (A.KUBN ,2 ,NVL(A.SZEI_TAISYO_K ,0 ),0)) " & _
-                                                              "  +SUM(DECODE (A.KUBN ,3 ,NVL(A.SZEI_TAISYO_K ,0 ),0)) AS " & strTSM
+                                                              "  +SUM(DECODE (A.KUBN ,3 ,NVL(A.SZEI_TAISYO_K ,0 ),0)) AS " & str項目名
 
                         End If
 
@@ -156,11 +156,11 @@ Partial Public Class mFrm買掛売掛明細
     Private Sub subKA残高明細_アイテム(ByVal int取得 As Integer)
 
         Dim intCnt As Integer
-        Dim strTM As String = Me.mstr取得(int取得)
+        Dim str親項目名 As String = Me.mstr取得(int取得)
 
         For intCnt = 1 To C_明細  '変更 '明細終わり迄 
             If gPara明細(intCnt).blnGetFlag = True Then
-                Dim strTSM As String = strTM & Me.mstr明細(intCnt)
+                Dim str項目名 As String = str親項目名 & Me.mstr明細(intCnt)
                 Select Case intCnt
                     Case 1 ' 前回残高
                     Case 2 ' 当月仕入
@@ -179,7 +179,7 @@ Partial Public Class mFrm買掛売掛明細
                     Case 15
                         ' KKEI counts only when TAXKUBN is 0. Every other tax class contributes 0
                         ' here.
-                        Me.mstrSQL_Item = Me.mstrSQL_Item & " ,CASE A.TAXKUBN WHEN 0 THEN COALESCE(A.KKEI ,0 ) ELSE 0 END AS " & strTSM
+                        Me.mstrSQL_Item = Me.mstrSQL_Item & " ,CASE A.TAXKUBN WHEN 0 THEN COALESCE(A.KKEI ,0 ) ELSE 0 END AS " & str項目名
 
                     Case 16
                     Case 17
@@ -206,13 +206,13 @@ Partial Public Class mFrm買掛売掛明細
                     Case 38
                     Case 39
                         ' No AS is used here; Oracle accepts an alias separated by a space.
-                        Me.mstrSQL_Item = Me.mstrSQL_Item & " ,COALESCE(A.TAXNO ,0 ) " & strTSM
+                        Me.mstrSQL_Item = Me.mstrSQL_Item & " ,COALESCE(A.TAXNO ,0 ) " & str項目名
                     Case 40 ' 消費税率
-                        Me.mstrSQL_Item = Me.mstrSQL_Item & " ,COALESCE(A.TAXRATE ,0 ) " & strTSM
+                        Me.mstrSQL_Item = Me.mstrSQL_Item & " ,COALESCE(A.TAXRATE ,0 ) " & str項目名
                     Case 41 ' 今回消費税率
-                        Me.mstrSQL_Item = Me.mstrSQL_Item & " ,COALESCE(A.TAXNO_D ,0 ) " & strTSM
+                        Me.mstrSQL_Item = Me.mstrSQL_Item & " ,COALESCE(A.TAXNO_D ,0 ) " & str項目名
                     Case 42
-                        Me.mstrSQL_Item = Me.mstrSQL_Item & " ,COALESCE(A.TAXRATE_D ,0 ) " & strTSM
+                        Me.mstrSQL_Item = Me.mstrSQL_Item & " ,COALESCE(A.TAXRATE_D ,0 ) " & str項目名
                 End Select
             End If
         Next
@@ -280,17 +280,17 @@ Partial Public Class mFrm買掛売掛明細
     ''' </summary>
     Private Sub subKA買掛_基本()
 
-        Dim intG As Integer
-        Dim intBUF As Integer
-        For intG = 0 To Me.mintGROUP_Max
+        Dim intCnt As Integer
+        Dim intNum As Integer
+        For intCnt = 0 To Me.mintGROUP_Max
 
-            intBUF = mintGroup(intG)
+            intNum = mintGroup(intCnt)
             '97：計算列は対象外
-            If intG = 0 Then
+            If intCnt = 0 Then
                 Me.mstrSQL_Group = Me.mstrSQL_Group & " GROUP BY  "
             Else
                 '顧客はずす
-                If intBUF = eKihon.Kyaku Or intBUF = eKihon.km客区分 Or intBUF > C_顧客 Then
+                If intNum = eKihon.Kyaku Or intNum = eKihon.km客区分 Or intNum > C_顧客 Then
                     GoTo NEXT_LOOP
                 ElseIf Not Me.mstrSQL_Group.EndsWith(" GROUP BY  ") Then
                     Me.mstrSQL_Head = Me.mstrSQL_Head & " , "
@@ -299,40 +299,40 @@ Partial Public Class mFrm買掛売掛明細
                 End If
             End If
 
-            Select Case intBUF
+            Select Case intNum
                 Case 1  '日付
-                    Me.mstrSQL_Head = Me.mstrSQL_Head & " NVL(A.DDATE ,0 ) AS  " & mstr基本(intBUF)
+                    Me.mstrSQL_Head = Me.mstrSQL_Head & " NVL(A.DDATE ,0 ) AS  " & mstr基本(intNum)
                     Me.mstrSQL_Group = Me.mstrSQL_Group & " A.DDATE "
                 Case 2  '店舗
                     ' Store and supplier come from the KAURKAN subquery Z, not A. The grouped
                     ' value then matches the column used in the join.
-                    Me.mstrSQL_Head = Me.mstrSQL_Head & " NVL(Z.ZTTENPO ,0 ) AS  " & mstr基本(intBUF)
+                    Me.mstrSQL_Head = Me.mstrSQL_Head & " NVL(Z.ZTTENPO ,0 ) AS  " & mstr基本(intNum)
                     Me.mstrSQL_Group = Me.mstrSQL_Group & " Z.ZTTENPO "
                 Case 3  '仕入先
-                    Me.mstrSQL_Head = Me.mstrSQL_Head & " NVL(Z.ZSIIRE,  0 ) AS " & mstr基本(intBUF)  '買掛用
+                    Me.mstrSQL_Head = Me.mstrSQL_Head & " NVL(Z.ZSIIRE,  0 ) AS " & mstr基本(intNum)  '買掛用
                     Me.mstrSQL_Group = Me.mstrSQL_Group & " Z.ZSIIRE "
                 Case 4  '顧客
                 Case 5
-                    Me.mstrSQL_Head = Me.mstrSQL_Head & " NVL(A.KUBN,  0 ) AS " & mstr基本(intBUF)
+                    Me.mstrSQL_Head = Me.mstrSQL_Head & " NVL(A.KUBN,  0 ) AS " & mstr基本(intNum)
                     Me.mstrSQL_Group = Me.mstrSQL_Group & " A.KUBN "
                 Case 6
-                    Me.mstrSQL_Head = Me.mstrSQL_Head & " NVL(A.DENP,  0 ) AS " & mstr基本(intBUF)
+                    Me.mstrSQL_Head = Me.mstrSQL_Head & " NVL(A.DENP,  0 ) AS " & mstr基本(intNum)
                     Me.mstrSQL_Group = Me.mstrSQL_Group & " A.DENP "
                 Case 7
-                    Me.mstrSQL_Head = Me.mstrSQL_Head & " NVL(A.SEQ ,  0 ) AS " & mstr基本(intBUF)
+                    Me.mstrSQL_Head = Me.mstrSQL_Head & " NVL(A.SEQ ,  0 ) AS " & mstr基本(intNum)
                     Me.mstrSQL_Group = Me.mstrSQL_Group & " A.SEQ "
                 Case 8
-                    Me.mstrSQL_Head = Me.mstrSQL_Head & " NVL(A.DKUBN ,  0 ) AS " & mstr基本(intBUF)
+                    Me.mstrSQL_Head = Me.mstrSQL_Head & " NVL(A.DKUBN ,  0 ) AS " & mstr基本(intNum)
                     Me.mstrSQL_Group = Me.mstrSQL_Group & " A.DKUBN "
                 Case 9
-                    Me.mstrSQL_Head = Me.mstrSQL_Head & " NVL(A.REGNO ,  0 ) AS " & mstr基本(intBUF)
+                    Me.mstrSQL_Head = Me.mstrSQL_Head & " NVL(A.REGNO ,  0 ) AS " & mstr基本(intNum)
                     Me.mstrSQL_Group = Me.mstrSQL_Group & " A.REGNO "
                 Case 10
-                    Me.mstrSQL_Head = Me.mstrSQL_Head & " NVL(A.GYO   ,  0 ) AS " & mstr基本(intBUF)
+                    Me.mstrSQL_Head = Me.mstrSQL_Head & " NVL(A.GYO   ,  0 ) AS " & mstr基本(intNum)
                     Me.mstrSQL_Group = Me.mstrSQL_Group & " A.GYO   "
                 Case 11
                 Case 12  '帳合
-                    Me.mstrSQL_Head = Me.mstrSQL_Head & " NVL(A.CYOUAI,  0 ) AS " & mstr基本(intBUF)
+                    Me.mstrSQL_Head = Me.mstrSQL_Head & " NVL(A.CYOUAI,  0 ) AS " & mstr基本(intNum)
                     Me.mstrSQL_Group = Me.mstrSQL_Group & " A.CYOUAI"
                 Case 13
                 Case 14

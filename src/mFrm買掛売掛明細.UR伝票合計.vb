@@ -118,87 +118,87 @@ Partial Public Class mFrm買掛売掛明細
         '*****************************************************
         '明細項目を作成する
         '*****************************************************
-        Dim int As Integer
-        Dim strITEMZ As String
-        Dim strITEMN As String
+        Dim i As Integer
+        Dim str親項目名 As String
+        Dim str項目名 As String
 
         '取得データを作成
-        strITEMZ = mstr取得(int取得)
+        str親項目名 = mstr取得(int取得)
 
         ' gPara明細 and mstr明細 are read up to index 42, though the cases end at 40, so flags set on
-        ' 41 and 42 add nothing. Each alias is mstr取得(int取得) followed by mstr明細(int), so the names
+        ' 41 and 42 add nothing. Each alias is mstr取得(int取得) followed by mstr明細(i), so the names
         ' must stay unique within one query.
-        For int = 1 To C_明細
-            If gPara明細(int).blnGetFlag = True Then
-                strITEMN = strITEMZ & mstr明細(int)
+        For i = 1 To C_明細
+            If gPara明細(i).blnGetFlag = True Then
+                str項目名 = str親項目名 & mstr明細(i)
 
-                Select Case int
+                Select Case i
                     Case 1 '-----
                     Case 2 '買掛、返品
-                        mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.DKUBN ,0,NVL(A.DATA11 ,0 ),0)) AS " & strITEMN
+                        mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.DKUBN ,0,NVL(A.DATA11 ,0 ),0)) AS " & str項目名
                     Case 3 '仕入
                         If gblnContainDkubn4 Then
                             ' DKUBN 4 is added only with gblnContainDkubn4, matching the DKUBN
                             ' list in the WHERE clause.
-                            mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.KUBN ,2 ,DECODE(A.DKUBN,3,NVL(A.DATA1,0 ),4,NVL(A.DATA1,0 ),0),0)) AS " & strITEMN
+                            mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.KUBN ,2 ,DECODE(A.DKUBN,3,NVL(A.DATA1,0 ),4,NVL(A.DATA1,0 ),0),0)) AS " & str項目名
                         Else
-                            mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.KUBN ,2 ,DECODE(A.DKUBN,3,NVL(A.DATA1,0 ),0),0)) AS " & strITEMN
+                            mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.KUBN ,2 ,DECODE(A.DKUBN,3,NVL(A.DATA1,0 ),0),0)) AS " & str項目名
                         End If
                     Case 4 '仕入戻し
-                        mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.DKUBN ,0,NVL(A.DATA10 ,0 ),0)) AS " & strITEMN
+                        mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.DKUBN ,0,NVL(A.DATA10 ,0 ),0)) AS " & str項目名
                     Case 5 '入出庫
                         ' Each SUM wraps its own NVL, so one null column does not blank the
                         ' combined total.
                         mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.KUBN ,1 ,DECODE(A.DKUBN,0,NVL(A.DATA10,0 ),0),0)) "
-                        mstrSQL_Item = mstrSQL_Item & "   +SUM(DECODE (A.KUBN ,1 ,DECODE(A.DKUBN,0,NVL(A.DATA11,0 ),0),0)) AS " & strITEMN
+                        mstrSQL_Item = mstrSQL_Item & "   +SUM(DECODE (A.KUBN ,1 ,DECODE(A.DKUBN,0,NVL(A.DATA11,0 ),0),0)) AS " & str項目名
                     Case 6 '相殺
                         mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.KUBN ,2 ,DECODE(A.DKUBN,0,NVL(A.DATA10,0 ),0),0)) "
-                        mstrSQL_Item = mstrSQL_Item & "   +SUM(DECODE (A.KUBN ,2 ,DECODE(A.DKUBN,0,NVL(A.DATA11,0 ),0),0)) AS " & strITEMN
+                        mstrSQL_Item = mstrSQL_Item & "   +SUM(DECODE (A.KUBN ,2 ,DECODE(A.DKUBN,0,NVL(A.DATA11,0 ),0),0)) AS " & str項目名
                     Case 7 '売上
                         If gblnContainDkubn4 Then
-                            mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.KUBN ,1 ,DECODE(A.DKUBN,3,NVL(A.DATA1,0 ),4,NVL(A.DATA1,0 ),0),0)) AS " & strITEMN
+                            mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.KUBN ,1 ,DECODE(A.DKUBN,3,NVL(A.DATA1,0 ),4,NVL(A.DATA1,0 ),0),0)) AS " & str項目名
                         Else
-                            mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.KUBN ,1 ,DECODE(A.DKUBN,3,NVL(A.DATA1,0 ),0),0)) AS " & strITEMN
+                            mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.KUBN ,1 ,DECODE(A.DKUBN,3,NVL(A.DATA1,0 ),0),0)) AS " & str項目名
                         End If
                     Case 8 '売上戻し
                         If gblnIsF0910IS = False Then
-                            mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.KUBN ,30,NVL(A.DATA1 ,0 ),0)) AS " & strITEMN
+                            mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.KUBN ,30,NVL(A.DATA1 ,0 ),0)) AS " & str項目名
                         Else
                             ' With the flag set, only DKUBN 30 to 38 count. Without it every KUBN
                             ' 30 line counts, including DKUBN 39 lines that case 9 also reports.
-                            mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.KUBN, 30, CASE WHEN A.DKUBN BETWEEN 30 AND 38 THEN NVL(A.DATA1,0) ELSE 0 END , 0 )) AS " & strITEMN
+                            mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.KUBN, 30, CASE WHEN A.DKUBN BETWEEN 30 AND 38 THEN NVL(A.DATA1,0) ELSE 0 END , 0 )) AS " & str項目名
                         End If
                     Case 9 '仮勘定
-                        mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.KUBN ,30 ,DECODE(A.DKUBN,39,NVL(A.DATA1,0 ),0),0)) AS " & strITEMN
+                        mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.KUBN ,30 ,DECODE(A.DKUBN,39,NVL(A.DATA1,0 ),0),0)) AS " & str項目名
                     Case 10 '値引
-                        mstrSQL_Item = mstrSQL_Item & " , +MIN(DECODE (A.DKUBN ,0,NVL(A.TANTO ,0 ),0)) AS " & strITEMN
+                        mstrSQL_Item = mstrSQL_Item & " , +MIN(DECODE (A.DKUBN ,0,NVL(A.TANTO ,0 ),0)) AS " & str項目名
                     Case 11 '返品
-                        mstrSQL_Item = mstrSQL_Item & " , +MIN(DECODE (A.KUBN ,30,NVL(A.TANTO ,0 ),0)) AS " & strITEMN
+                        mstrSQL_Item = mstrSQL_Item & " , +MIN(DECODE (A.KUBN ,30,NVL(A.TANTO ,0 ),0)) AS " & str項目名
                     Case 12 '-----
                     Case 13 '-----
                     Case 14 '-----
                     Case 15 '-----
                     Case 16 'ヒント1
-                        mstrSQL_Item = mstrSQL_Item & " , MIN(NVL(A.MEMO1  ,' ')) AS " & strITEMN
+                        mstrSQL_Item = mstrSQL_Item & " , MIN(NVL(A.MEMO1  ,' ')) AS " & str項目名
                     Case 17 'ヒント2
-                        mstrSQL_Item = mstrSQL_Item & " , MIN(NVL(A.MEMO2  ,' ')) AS " & strITEMN
+                        mstrSQL_Item = mstrSQL_Item & " , MIN(NVL(A.MEMO2  ,' ')) AS " & str項目名
                     Case 18 '-----
                     Case 19 'ヒント3
                     Case 20 'SUMALL
                         ' Unlike cases 5 and 6, this sums DATA10 and DATA11 over every row,
                         ' whatever the KUBN and DKUBN.
                         mstrSQL_Item = mstrSQL_Item & " , +SUM( NVL(A.DATA10, 0)) "
-                        mstrSQL_Item = mstrSQL_Item & "   +SUM( NVL(A.DATA11, 0)) AS " & strITEMN
+                        mstrSQL_Item = mstrSQL_Item & "   +SUM( NVL(A.DATA11, 0)) AS " & str項目名
                     Case 21 '-----
                     Case 22 '-----
                     Case 23 '-----
                     Case 24 '-----
                     Case 25 '消費税課税
-                        mstrSQL_Item = mstrSQL_Item & " , +SUM( NVL(A.DATA7, 0) ) AS " & strITEMN
+                        mstrSQL_Item = mstrSQL_Item & " , +SUM( NVL(A.DATA7, 0) ) AS " & str項目名
                     Case 26 '非課税
-                        mstrSQL_Item = mstrSQL_Item & " , +SUM( NVL(A.DATA8, 0) ) AS " & strITEMN
+                        mstrSQL_Item = mstrSQL_Item & " , +SUM( NVL(A.DATA8, 0) ) AS " & str項目名
                     Case 27 '消費税
-                        mstrSQL_Item = mstrSQL_Item & " , +SUM( NVL(A.DATA9, 0) ) AS " & strITEMN
+                        mstrSQL_Item = mstrSQL_Item & " , +SUM( NVL(A.DATA9, 0) ) AS " & str項目名
                     Case 28 '-----
                     Case 29 '-----
                     Case 30 '-----
@@ -209,16 +209,16 @@ Partial Public Class mFrm買掛売掛明細
                     Case 35 'ヒント4
                         ' This DECODE has no default, so rows other than DKUBN 0 give null and MAX
                         ' ignores them. The result is null when the group has no DKUBN 0 row.
-                        mstrSQL_Item = mstrSQL_Item & " , Max(DECODE (A.DKUBN ,0,NVL(A.MEMO1 ,' ' ))) AS " & strITEMN
+                        mstrSQL_Item = mstrSQL_Item & " , Max(DECODE (A.DKUBN ,0,NVL(A.MEMO1 ,' ' ))) AS " & str項目名
                     Case 36 'ヒント5
-                        mstrSQL_Item = mstrSQL_Item & " , MAX(DECODE (A.DKUBN ,0,NVL(A.MEMO2 ,' ' ))) AS " & strITEMN
+                        mstrSQL_Item = mstrSQL_Item & " , MAX(DECODE (A.DKUBN ,0,NVL(A.MEMO2 ,' ' ))) AS " & str項目名
                     Case 37 '-----
                     Case 38 '-----
                     Case 39 '-----
                     Case 40 '-----
                 End Select
             End If
-        Next int
+        Next i
 
     End Sub
 
@@ -428,63 +428,63 @@ Partial Public Class mFrm買掛売掛明細
         '*****************************************************
         '明細項目を作成する
         '*****************************************************
-        Dim int As Integer
-        Dim strITEMZ As String
-        Dim strITEMN As String
+        Dim i As Integer
+        Dim str親項目名 As String
+        Dim str項目名 As String
 
         '取得データを作成
-        strITEMZ = mstr取得(int取得)
+        str親項目名 = mstr取得(int取得)
 
         ' Same bounds and alias rule as subUR合計_アイテム. Cases 7, 16, 17 and 22 to 40 add no column
         ' even when flagged.
-        For int = 1 To C_明細
-            If gPara明細(int).blnGetFlag = True Then
-                strITEMN = strITEMZ & mstr明細(int)
+        For i = 1 To C_明細
+            If gPara明細(i).blnGetFlag = True Then
+                str項目名 = str親項目名 & mstr明細(i)
 
-                Select Case int
+                Select Case i
                     Case 1 '消費税課税 
-                        mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.DKUBN ,0,Coalesce(A.DATA7 ,0 ),0)) AS " & strITEMN
+                        mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.DKUBN ,0,Coalesce(A.DATA7 ,0 ),0)) AS " & str項目名
                     Case 2 '非課税 
-                        mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.DKUBN ,0,Coalesce(A.DATA8 ,0 ),0)) AS " & strITEMN
+                        mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.DKUBN ,0,Coalesce(A.DATA8 ,0 ),0)) AS " & str項目名
                     Case 3 '消費税
-                        mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.DKUBN ,0,Coalesce(A.DATA9 ,0 ),0)) AS " & strITEMN
+                        mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.DKUBN ,0,Coalesce(A.DATA9 ,0 ),0)) AS " & str項目名
                     Case 4 '仕入戻し
-                        mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.DKUBN ,0,Coalesce(A.DATA10 ,0 ),0)) AS " & strITEMN
+                        mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.DKUBN ,0,Coalesce(A.DATA10 ,0 ),0)) AS " & str項目名
                     Case 5 '買掛
-                        mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.DKUBN ,0,Coalesce(A.DATA11 ,0 ),0)) AS " & strITEMN
+                        mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.DKUBN ,0,Coalesce(A.DATA11 ,0 ),0)) AS " & str項目名
                     Case 6 '売上
                         If gblnContainDkubn4 Then
-                            mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.DKUBN ,3,Coalesce(A.DATA1 ,0 ),4,Coalesce(A.DATA1 ,0 ),0)) AS " & strITEMN
+                            mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.DKUBN ,3,Coalesce(A.DATA1 ,0 ),4,Coalesce(A.DATA1 ,0 ),0)) AS " & str項目名
                         Else
-                            mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.DKUBN ,3,Coalesce(A.DATA1 ,0 ),0)) AS " & strITEMN
+                            mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.DKUBN ,3,Coalesce(A.DATA1 ,0 ),0)) AS " & str項目名
                         End If
                     Case 7 '売上戻し
                     Case 8 'INSTEED SIGHT
-                        mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.KUBN ,30,Coalesce(A.DATA1 ,0 ),0)) AS " & strITEMN
+                        mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.KUBN ,30,Coalesce(A.DATA1 ,0 ),0)) AS " & str項目名
                     Case 9 '仮勘定
-                        mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.DKUBN ,30,Coalesce(A.DATA1 ,0 ),0)) AS " & strITEMN
+                        mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.DKUBN ,30,Coalesce(A.DATA1 ,0 ),0)) AS " & str項目名
                     Case 10 '売掛仮勘定
-                        mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.DKUBN ,31,Coalesce(A.DATA1 ,0 ),0)) AS " & strITEMN
+                        mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.DKUBN ,31,Coalesce(A.DATA1 ,0 ),0)) AS " & str項目名
                     Case 11 '売上値引
-                        mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.DKUBN ,32,Coalesce(A.DATA1 ,0 ),0)) AS " & strITEMN
+                        mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.DKUBN ,32,Coalesce(A.DATA1 ,0 ),0)) AS " & str項目名
                     Case 12 '手数料  
-                        mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.DKUBN ,33,Coalesce(A.DATA1 ,0 ),0)) AS " & strITEMN
+                        mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.DKUBN ,33,Coalesce(A.DATA1 ,0 ),0)) AS " & str項目名
                     Case 13 '割戻し  
-                        mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.DKUBN ,34,Coalesce(A.DATA1 ,0 ),0)) AS " & strITEMN
+                        mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.DKUBN ,34,Coalesce(A.DATA1 ,0 ),0)) AS " & str項目名
                     Case 14 '儀店割戻し 
-                        mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.DKUBN ,35,Coalesce(A.DATA1 ,0 ),0)) AS " & strITEMN
+                        mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.DKUBN ,35,Coalesce(A.DATA1 ,0 ),0)) AS " & str項目名
                     Case 15 '一般経費
-                        mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.DKUBN ,36,Coalesce(A.DATA1 ,0 ),0)) AS " & strITEMN
+                        mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.DKUBN ,36,Coalesce(A.DATA1 ,0 ),0)) AS " & str項目名
                     Case 16 'INSTEED SIGHT
                     Case 17 '(-------)
                     Case 18 '仮払金
-                        mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.DKUBN ,37,Coalesce(A.DATA1 ,0 ),0)) AS " & strITEMN
+                        mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.DKUBN ,37,Coalesce(A.DATA1 ,0 ),0)) AS " & str項目名
                     Case 19 '仮受金
-                        mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.DKUBN ,38,Coalesce(A.DATA1 ,0 ),0)) AS " & strITEMN
+                        mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.DKUBN ,38,Coalesce(A.DATA1 ,0 ),0)) AS " & str項目名
                     Case 20 '入金
-                        mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.DKUBN ,39,Coalesce(A.DATA1 ,0 ),0)) AS " & strITEMN
+                        mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.DKUBN ,39,Coalesce(A.DATA1 ,0 ),0)) AS " & str項目名
                     Case 21 '貸方
-                        mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.DKUBN ,40,Coalesce(A.DATA1 ,0 ),0)) AS " & strITEMN
+                        mstrSQL_Item = mstrSQL_Item & " , +SUM(DECODE (A.DKUBN ,40,Coalesce(A.DATA1 ,0 ),0)) AS " & str項目名
                     Case 22 '
                     Case 23 '
                     Case 24 '
@@ -506,7 +506,7 @@ Partial Public Class mFrm買掛売掛明細
                     Case 40 '
                 End Select
             End If
-        Next int
+        Next i
     End Sub
 #End Region
 
@@ -596,32 +596,32 @@ Partial Public Class mFrm買掛売掛明細
         '*****************************************************
         '明細項目を作成する
         '*****************************************************
-        Dim int As Integer
-        Dim strITEMZ As String
-        Dim strITEMN As String
+        Dim i As Integer
+        Dim str親項目名 As String
+        Dim str項目名 As String
 
         '取得データを作成
-        strITEMZ = mstr取得(int取得)
+        str親項目名 = mstr取得(int取得)
 
         ' Only cases 1 to 5 add a column; any other flagged index up to 42 is ignored.
-        For int = 1 To C_明細
-            If gPara明細(int).blnGetFlag = True Then
-                strITEMN = strITEMZ & mstr明細(int)
+        For i = 1 To C_明細
+            If gPara明細(i).blnGetFlag = True Then
+                str項目名 = str親項目名 & mstr明細(i)
 
-                Select Case int
+                Select Case i
                     Case 1 '消費税課税 
-                        mstrSQL_Item = mstrSQL_Item & " , +SUM(Coalesce(A.DATA1 ,0 )) AS " & strITEMN
+                        mstrSQL_Item = mstrSQL_Item & " , +SUM(Coalesce(A.DATA1 ,0 )) AS " & str項目名
                     Case 2 '非課税 
-                        mstrSQL_Item = mstrSQL_Item & " , +SUM(Coalesce(A.DATA2 ,0 )) AS " & strITEMN
+                        mstrSQL_Item = mstrSQL_Item & " , +SUM(Coalesce(A.DATA2 ,0 )) AS " & str項目名
                     Case 3 '消費税
-                        mstrSQL_Item = mstrSQL_Item & " , +SUM(Coalesce(A.DATA3 ,0 )) AS " & strITEMN
+                        mstrSQL_Item = mstrSQL_Item & " , +SUM(Coalesce(A.DATA3 ,0 )) AS " & str項目名
                     Case 4 '仕入戻し
-                        mstrSQL_Item = mstrSQL_Item & " , +SUM(Coalesce(A.DATA4 ,0 )) AS " & strITEMN
+                        mstrSQL_Item = mstrSQL_Item & " , +SUM(Coalesce(A.DATA4 ,0 )) AS " & str項目名
                     Case 5 '仕入戻し
-                        mstrSQL_Item = mstrSQL_Item & " , +SUM(Coalesce(A.DATA5 ,0 )) AS " & strITEMN
+                        mstrSQL_Item = mstrSQL_Item & " , +SUM(Coalesce(A.DATA5 ,0 )) AS " & str項目名
                 End Select
             End If
-        Next int
+        Next i
     End Sub
 #End Region
 

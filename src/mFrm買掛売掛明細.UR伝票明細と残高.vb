@@ -53,11 +53,11 @@ Partial Public Class mFrm買掛売掛明細
 
     'Source添付)伝票明細、伝票、残高で合計を作成する処理を統合（補助科目ごと）(20150902-_start)
     Private Sub subUR合計_消費税(ByVal int取得 As Integer)
-        Dim C_AddItem As String
+        Dim str親項目名 As String
         Dim i As Integer
 
         'UPGRADE_WARNING: 配列 mstr取得 の下限が 0 から 1 に変わりました。 詳細については、'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm をクリックしてください。
-        C_AddItem = mstr取得(int取得)
+        str親項目名 = mstr取得(int取得)
 
         ' gPara明細 and mstr明細 are read from 1 through C_明細, so both need at least index 42. An item
         ' that is not flagged, or is flagged but has no Case below, adds no column.
@@ -65,23 +65,23 @@ Partial Public Class mFrm買掛売掛明細
             'UPGRADE_WARNING: 配列 gPara明細 の下限が 0 から 1 に変わりました。 詳細については、'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm をクリックしてください。
             If gPara明細(i).blnGetFlag = True Then
                 ' ① 明細項目名を編集し、
-                Dim C_ItemName As String
+                Dim str項目名 As String
                 'UPGRADE_WARNING: 配列 mstr明細 の下限が 0 から 1 に変わりました。 詳細については、'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm をクリックしてください。
-                C_ItemName = C_AddItem & mstr明細(i)
+                str項目名 = str親項目名 & mstr明細(i)
 
                 ' ② 作成するSQL文を決定する。
                 Select Case i
                     Case 3  '税抜集計
                         ' Null amounts count as 0 within the sum.
-                        mstrSQL_Item = mstrSQL_Item & " , +SUM(Coalesce(A.DATA3 ,0 )) AS " & C_ItemName
+                        mstrSQL_Item = mstrSQL_Item & " , +SUM(Coalesce(A.DATA3 ,0 )) AS " & str項目名
                     Case 4  '消費税集計
-                        mstrSQL_Item = mstrSQL_Item & " , +SUM(Coalesce(A.DATA4 ,0 )) AS " & C_ItemName
+                        mstrSQL_Item = mstrSQL_Item & " , +SUM(Coalesce(A.DATA4 ,0 )) AS " & str項目名
                     Case 5  '免税集計
-                        mstrSQL_Item = mstrSQL_Item & " , +SUM(Coalesce(A.DATA5 ,0 )) AS " & C_ItemName
+                        mstrSQL_Item = mstrSQL_Item & " , +SUM(Coalesce(A.DATA5 ,0 )) AS " & str項目名
                     Case 6  '非課税集計
-                        mstrSQL_Item = mstrSQL_Item & " , +SUM(Coalesce(A.DATA6 ,0 )) AS " & C_ItemName
+                        mstrSQL_Item = mstrSQL_Item & " , +SUM(Coalesce(A.DATA6 ,0 )) AS " & str項目名
                     Case 7  '返品税集計
-                        mstrSQL_Item = mstrSQL_Item & " , +SUM(Coalesce(A.DATA7 ,0 )) AS " & C_ItemName
+                        mstrSQL_Item = mstrSQL_Item & " , +SUM(Coalesce(A.DATA7 ,0 )) AS " & str項目名
                 End Select
             End If
         Next i
@@ -203,20 +203,20 @@ Partial Public Class mFrm買掛売掛明細
     End Sub
 
     Private Sub subUR売掛_明細(ByVal int取得 As Integer)
-        Dim C_AddItem As String
+        Dim str親項目名 As String
         Dim i As Integer
 
         'UPGRADE_WARNING: 配列 mstr取得 の下限が 0 から 1 に変わりました。 詳細については、'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm をクリックしてください。
-        C_AddItem = mstr取得(int取得)
+        str親項目名 = mstr取得(int取得)
 
         ' Items 35, 36, 1 and 25 are matched below but add no column even when flagged.
         For i = 1 To C_明細
             'UPGRADE_WARNING: 配列 gPara明細 の下限が 0 から 1 に変わりました。 詳細については、'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm をクリックしてください。
             If gPara明細(i).blnGetFlag = True Then
                 ' ① 明細項目名を編集し、
-                Dim C_ItemName As String
+                Dim str項目名 As String
                 'UPGRADE_WARNING: 配列 mstr明細 の下限が 0 から 1 に変わりました。 詳細については、'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm をクリックしてください。
-                C_ItemName = C_AddItem & mstr明細(i)
+                str項目名 = str親項目名 & mstr明細(i)
 
                 ' ② 作成するSQL文を決定する。
                 Select Case i
@@ -227,51 +227,51 @@ Partial Public Class mFrm買掛売掛明細
                         ' Each line fills only one of the two columns, chosen by its KUBN. KUBN 2
                         ' goes here and KUBN 1 goes to the case-7 column, while the other column
                         ' gets 0.
-                        mstrSQL_Item = mstrSQL_Item & " ,DECODE (A.KUBN ,2 ,NVL(A.URKEIS ,0 ),0) AS " & C_ItemName
+                        mstrSQL_Item = mstrSQL_Item & " ,DECODE (A.KUBN ,2 ,NVL(A.URKEIS ,0 ),0) AS " & str項目名
                     Case 7  'mstr明細(7) = "売上額(税込)"
-                        mstrSQL_Item = mstrSQL_Item & " ,DECODE (A.KUBN ,1 ,NVL(A.URKEIS ,0 ),0) AS " & C_ItemName
+                        mstrSQL_Item = mstrSQL_Item & " ,DECODE (A.KUBN ,1 ,NVL(A.URKEIS ,0 ),0) AS " & str項目名
                     Case 9 'mstr明細(9) = "点数"
-                        mstrSQL_Item = mstrSQL_Item & " ,NVL(A.KOSU  ,0 ) AS " & C_ItemName
+                        mstrSQL_Item = mstrSQL_Item & " ,NVL(A.KOSU  ,0 ) AS " & str項目名
                     Case 10 'mstr明細(10) = "行数"
-                        mstrSQL_Item = mstrSQL_Item & " ,NVL(A.GYO  ,0 ) AS " & C_ItemName
+                        mstrSQL_Item = mstrSQL_Item & " ,NVL(A.GYO  ,0 ) AS " & str項目名
                     Case 11 'mstr明細(11) = "部門"
-                        mstrSQL_Item = mstrSQL_Item & " ,NVL(A.BUMON ,0 ) AS " & C_ItemName
+                        mstrSQL_Item = mstrSQL_Item & " ,NVL(A.BUMON ,0 ) AS " & str項目名
                     Case 12 'mstr明細(12) = "商品"
                         ' An alias without AS is still valid Oracle syntax.
-                        mstrSQL_Item = mstrSQL_Item & " ,NVL(A.JAN ,0 ) " & C_ItemName
+                        mstrSQL_Item = mstrSQL_Item & " ,NVL(A.JAN ,0 ) " & str項目名
                     Case 18 'mstr明細(18) = "消費税額"
-                        mstrSQL_Item = mstrSQL_Item & " ,NVL(A.URKINS ,0 ) " & C_ItemName
+                        mstrSQL_Item = mstrSQL_Item & " ,NVL(A.URKINS ,0 ) " & str項目名
                     Case 21 'mstr明細(21) = "課税区分"
-                        mstrSQL_Item = mstrSQL_Item & " ,NVL(A.TAXKUBN ,0 ) " & C_ItemName
+                        mstrSQL_Item = mstrSQL_Item & " ,NVL(A.TAXKUBN ,0 ) " & str項目名
                     Case 22 'mstr明細(22) = "伝票金額"
-                        mstrSQL_Item = mstrSQL_Item & " ,NVL(A.URKIN ,0 ) " & C_ItemName
+                        mstrSQL_Item = mstrSQL_Item & " ,NVL(A.URKIN ,0 ) " & str項目名
                     Case 23 'mstr明細(23) = "売上額(税抜)"
                         ' Same split as above on URKEI: KUBN 2 fills this column and KUBN 1 fills
                         ' the case-24 column.
-                        mstrSQL_Item = mstrSQL_Item & " ,DECODE (A.KUBN ,2 ,NVL(A.URKEI ,0 ),0) AS " & C_ItemName
+                        mstrSQL_Item = mstrSQL_Item & " ,DECODE (A.KUBN ,2 ,NVL(A.URKEI ,0 ),0) AS " & str項目名
                     Case 24 'mstr明細(24) = "売上額(税込)"
-                        mstrSQL_Item = mstrSQL_Item & " ,DECODE (A.KUBN ,1 ,NVL(A.URKEI ,0 ),0) AS " & C_ItemName
+                        mstrSQL_Item = mstrSQL_Item & " ,DECODE (A.KUBN ,1 ,NVL(A.URKEI ,0 ),0) AS " & str項目名
                     Case 25  'mstr明細(25) = "--"
                     Case 26  'mstr明細(26) = "番号"
-                        mstrSQL_Item = mstrSQL_Item & " ,NVL(A.TAXNO ,0 ) " & C_ItemName
+                        mstrSQL_Item = mstrSQL_Item & " ,NVL(A.TAXNO ,0 ) " & str項目名
                     Case 29  'mstr明細(29) = "売上金額"
                         ' Without gblnGetUkin, a flagged item 29 or 30 adds no column to the
                         ' result.
                         If gblnGetUkin = True Then
-                            mstrSQL_Item = mstrSQL_Item & " ,NVL(A.UKIN ,0 ) " & C_ItemName
+                            mstrSQL_Item = mstrSQL_Item & " ,NVL(A.UKIN ,0 ) " & str項目名
                         End If
                     Case 30 'mstr明細(30) = "売上金額(消費税)"
                         If gblnGetUkin = True Then
-                            mstrSQL_Item = mstrSQL_Item & " ,NVL(A.UKINS ,0 ) " & C_ItemName
+                            mstrSQL_Item = mstrSQL_Item & " ,NVL(A.UKINS ,0 ) " & str項目名
                         End If
                     Case 31 'mstr明細(31) = "値引金額"
-                        mstrSQL_Item = mstrSQL_Item & " ,NVL(A.NEBK ,0 ) " & C_ItemName
+                        mstrSQL_Item = mstrSQL_Item & " ,NVL(A.NEBK ,0 ) " & str項目名
                     Case 32  'mstr明細(32) = "値引金額(消費税)"
-                        mstrSQL_Item = mstrSQL_Item & " ,NVL(A.NEBKS ,0 ) " & C_ItemName
+                        mstrSQL_Item = mstrSQL_Item & " ,NVL(A.NEBKS ,0 ) " & str項目名
                     Case 33  'mstr明細(33) = "ポイント利用額"
-                        mstrSQL_Item = mstrSQL_Item & " ,NVL(A.DATEPAIED ,0 ) " & C_ItemName
+                        mstrSQL_Item = mstrSQL_Item & " ,NVL(A.DATEPAIED ,0 ) " & str項目名
                     Case 34 'mstr明細(34) = "ポイント"
-                        mstrSQL_Item = mstrSQL_Item & " ,NVL(A.APPLYPOINT ,0 ) " & C_ItemName
+                        mstrSQL_Item = mstrSQL_Item & " ,NVL(A.APPLYPOINT ,0 ) " & str項目名
                 End Select
             End If
         Next i
@@ -483,115 +483,115 @@ Partial Public Class mFrm買掛売掛明細
     ' 00/06/03 追加ブロック追加　　　エンド
 
     Private Sub subUR売掛_明細_A(ByVal int取得 As Integer)
-        Dim C_AddItem As String
+        Dim str親項目名 As String
         Dim i As Integer
 
         'UPGRADE_WARNING: 配列 mstr取得 の下限が 0 から 1 に変わりました。 詳細については、'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm をクリックしてください。
-        C_AddItem = mstr取得(int取得)
+        str親項目名 = mstr取得(int取得)
 
         For i = 1 To C_明細
             'UPGRADE_WARNING: 配列 gPara明細 の下限が 0 から 1 に変わりました。 詳細については、'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm をクリックしてください。
             If gPara明細(i).blnGetFlag = True Then
                 ' ① 明細項目名を編集し、
-                Dim C_ItemName As String
+                Dim str項目名 As String
                 'UPGRADE_WARNING: 配列 mstr明細 の下限が 0 から 1 に変わりました。 詳細については、'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm をクリックしてください。
-                C_ItemName = C_AddItem & mstr明細(i)
+                str項目名 = str親項目名 & mstr明細(i)
 
                 ' ② 作成するSQL文を決定する。
                 Select Case i
                     Case 3
                         If gblnUseJUTZT = True Then
-                            mstrSQL_Item = mstrSQL_Item & " ,NVL(C.UKIN  ,0 ) AS " & C_ItemName
+                            mstrSQL_Item = mstrSQL_Item & " ,NVL(C.UKIN  ,0 ) AS " & str項目名
                         Else
-                            mstrSQL_Item = mstrSQL_Item & " ,NVL(A.UKIN  ,0 ) AS " & C_ItemName
+                            mstrSQL_Item = mstrSQL_Item & " ,NVL(A.UKIN  ,0 ) AS " & str項目名
                         End If
                     Case 4
                         If gblnUseJUTZT = True Then
-                            mstrSQL_Item = mstrSQL_Item & " ,NVL(C.UKINS  ,0 ) AS " & C_ItemName
+                            mstrSQL_Item = mstrSQL_Item & " ,NVL(C.UKINS  ,0 ) AS " & str項目名
                         Else
-                            mstrSQL_Item = mstrSQL_Item & " ,NVL(A.UKINS  ,0 ) AS " & C_ItemName
+                            mstrSQL_Item = mstrSQL_Item & " ,NVL(A.UKINS  ,0 ) AS " & str項目名
                         End If
                     Case 5
                         If gblnUseJUTZT = True Then
-                            mstrSQL_Item = mstrSQL_Item & " ,NVL(C.URKIN  ,0 ) AS " & C_ItemName
+                            mstrSQL_Item = mstrSQL_Item & " ,NVL(C.URKIN  ,0 ) AS " & str項目名
                         Else
-                            mstrSQL_Item = mstrSQL_Item & " ,NVL(A.URKIN  ,0 ) AS " & C_ItemName
+                            mstrSQL_Item = mstrSQL_Item & " ,NVL(A.URKIN  ,0 ) AS " & str項目名
                         End If
                     Case 6
                         If gblnUseJUTZT = True Then
-                            mstrSQL_Item = mstrSQL_Item & " ,NVL(C.URKINs  ,0 ) AS " & C_ItemName
+                            mstrSQL_Item = mstrSQL_Item & " ,NVL(C.URKINs  ,0 ) AS " & str項目名
                         Else
-                            mstrSQL_Item = mstrSQL_Item & " ,NVL(A.URKINs  ,0 ) AS " & C_ItemName
+                            mstrSQL_Item = mstrSQL_Item & " ,NVL(A.URKINs  ,0 ) AS " & str項目名
                         End If
                     Case 7
                         If gblnUseJUTZT = True Then
-                            mstrSQL_Item = mstrSQL_Item & " ,NVL(C.URKEI  ,0 ) AS " & C_ItemName
+                            mstrSQL_Item = mstrSQL_Item & " ,NVL(C.URKEI  ,0 ) AS " & str項目名
                         Else
-                            mstrSQL_Item = mstrSQL_Item & " ,NVL(A.URKEI  ,0 ) AS " & C_ItemName
+                            mstrSQL_Item = mstrSQL_Item & " ,NVL(A.URKEI  ,0 ) AS " & str項目名
                         End If
                     Case 8
                         If gblnUseJUTZT = True Then
-                            mstrSQL_Item = mstrSQL_Item & " ,NVL(C.URKEIS ,0 ) AS " & C_ItemName
+                            mstrSQL_Item = mstrSQL_Item & " ,NVL(C.URKEIS ,0 ) AS " & str項目名
                         Else
-                            mstrSQL_Item = mstrSQL_Item & " ,NVL(A.URKEIS ,0 ) AS " & C_ItemName
+                            mstrSQL_Item = mstrSQL_Item & " ,NVL(A.URKEIS ,0 ) AS " & str項目名
                         End If
                     Case 9 'mstr明細(9) = "点数"
                         If gblnUseJUTZT = True Then
-                            mstrSQL_Item = mstrSQL_Item & " ,NVL(C.KOSU  ,0 ) AS " & C_ItemName
+                            mstrSQL_Item = mstrSQL_Item & " ,NVL(C.KOSU  ,0 ) AS " & str項目名
                         Else
-                            mstrSQL_Item = mstrSQL_Item & " ,NVL(A.KOSU  ,0 ) AS " & C_ItemName
+                            mstrSQL_Item = mstrSQL_Item & " ,NVL(A.KOSU  ,0 ) AS " & str項目名
                         End If
                     Case 10
                         If gblnUseJUTZT = True Then
-                            mstrSQL_Item = mstrSQL_Item & " ,NVL(A.GYO  ,0 ) AS " & C_ItemName
+                            mstrSQL_Item = mstrSQL_Item & " ,NVL(A.GYO  ,0 ) AS " & str項目名
                         Else
-                            mstrSQL_Item = mstrSQL_Item & " ,NVL(A.GYO  ,0 ) AS " & C_ItemName
+                            mstrSQL_Item = mstrSQL_Item & " ,NVL(A.GYO  ,0 ) AS " & str項目名
                         End If
                     Case 11 'mstr明細(11) = "部門"
                         If gblnUseJUTZT = True Then
-                            mstrSQL_Item = mstrSQL_Item & " ,NVL(C.BUMON ,0 ) AS " & C_ItemName
+                            mstrSQL_Item = mstrSQL_Item & " ,NVL(C.BUMON ,0 ) AS " & str項目名
                         Else
-                            mstrSQL_Item = mstrSQL_Item & " ,NVL(A.BUMON ,0 ) AS " & C_ItemName
+                            mstrSQL_Item = mstrSQL_Item & " ,NVL(A.BUMON ,0 ) AS " & str項目名
                         End If
 
                     Case 12 'mstr明細(12) = "商品"
                         If gblnUseJUTZT = True Then
-                            mstrSQL_Item = mstrSQL_Item & " ,NVL(C.JAN ,0 ) " & C_ItemName
+                            mstrSQL_Item = mstrSQL_Item & " ,NVL(C.JAN ,0 ) " & str項目名
                         Else
-                            mstrSQL_Item = mstrSQL_Item & " ,NVL(A.JAN ,0 ) " & C_ItemName
+                            mstrSQL_Item = mstrSQL_Item & " ,NVL(A.JAN ,0 ) " & str項目名
                         End If
                     Case 34 'mstr明細(34) = "単価"
                         If gblnUseJUTZT = True Then
-                            mstrSQL_Item = mstrSQL_Item & " ,NVL(C.TEIKA   ,0 ) " & C_ItemName
+                            mstrSQL_Item = mstrSQL_Item & " ,NVL(C.TEIKA   ,0 ) " & str項目名
                         Else
-                            mstrSQL_Item = mstrSQL_Item & " ,NVL(C.TEIKA   ,0 ) " & C_ItemName
+                            mstrSQL_Item = mstrSQL_Item & " ,NVL(C.TEIKA   ,0 ) " & str項目名
                         End If
                     Case 35 'mstr明細(35) = "商品名"
                         If gblnUseJUTZT = True Then
                             ' MKUBN 9 shows MEMO1, MKUBN 1 shows SNM, and any other value shows
                             ' the department name from D.
-                            mstrSQL_Item = mstrSQL_Item & " ,CASE WHEN A.MKUBN = 9 THEN NVL(A.MEMO1, ' ') WHEN A.MKUBN = 1 THEN NVL(A.SNM, ' ') ELSE NVL(D.NM, ' ') END " & C_ItemName
+                            mstrSQL_Item = mstrSQL_Item & " ,CASE WHEN A.MKUBN = 9 THEN NVL(A.MEMO1, ' ') WHEN A.MKUBN = 1 THEN NVL(A.SNM, ' ') ELSE NVL(D.NM, ' ') END " & str項目名
                         Else
-                            mstrSQL_Item = mstrSQL_Item & " ,NVL(C.NM      ,' ') " & C_ItemName
+                            mstrSQL_Item = mstrSQL_Item & " ,NVL(C.NM      ,' ') " & str項目名
                         End If
 
                     Case 36 'mstr明細(36) = "品番"
                         If gblnUseJUTZT = True Then
-                            mstrSQL_Item = mstrSQL_Item & " ,NVL(C.HINBAN   ,' ') " & C_ItemName
+                            mstrSQL_Item = mstrSQL_Item & " ,NVL(C.HINBAN   ,' ') " & str項目名
                         Else
-                            mstrSQL_Item = mstrSQL_Item & " ,NVL(C.HINBAN   ,' ') " & C_ItemName
+                            mstrSQL_Item = mstrSQL_Item & " ,NVL(C.HINBAN   ,' ') " & str項目名
                         End If
                     Case 37 'mstr明細(37) = "色"
                         If gblnUseJUTZT = True Then
-                            mstrSQL_Item = mstrSQL_Item & " ,NVL(C.COLOR   ,' ') " & C_ItemName
+                            mstrSQL_Item = mstrSQL_Item & " ,NVL(C.COLOR   ,' ') " & str項目名
                         Else
-                            mstrSQL_Item = mstrSQL_Item & " ,NVL(C.COLOR   ,' ') " & C_ItemName
+                            mstrSQL_Item = mstrSQL_Item & " ,NVL(C.COLOR   ,' ') " & str項目名
                         End If
                     Case 38 'mstr明細(38) = "サイズ"
                         If gblnUseJUTZT = True Then
-                            mstrSQL_Item = mstrSQL_Item & " ,NVL(C.SSIZE   ,' ') " & C_ItemName
+                            mstrSQL_Item = mstrSQL_Item & " ,NVL(C.SSIZE   ,' ') " & str項目名
                         Else
-                            mstrSQL_Item = mstrSQL_Item & " ,NVL(C.SSIZE   ,' ') " & C_ItemName
+                            mstrSQL_Item = mstrSQL_Item & " ,NVL(C.SSIZE   ,' ') " & str項目名
                         End If
                 End Select
             End If

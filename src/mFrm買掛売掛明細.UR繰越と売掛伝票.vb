@@ -230,19 +230,19 @@ Partial Public Class mFrm買掛売掛明細
     ''' Group must receive the same separators and columns in the same order.
     ''' </summary>
     Private Sub subUR売掛_基本()
-        Dim i_mintGroup As Integer
-        Dim pintGet As Integer
+        Dim i As Integer
+        Dim i基本 As Integer
 
-        For i_mintGroup = 0 To mintGROUP_Max
+        For i = 0 To mintGROUP_Max
 
-            pintGet = mintGroup(i_mintGroup)
+            i基本 = mintGroup(i)
 
-            If i_mintGroup = 0 Then
+            If i = 0 Then
                 mstrSQL_Group = mstrSQL_Group & " GROUP BY  "
             Else
                 ' No comma goes before the first column that is emitted.
                 If mstrSQL_Group.EndsWith(" GROUP BY  ") Then GoTo JunpSaki
-                Select Case pintGet
+                Select Case i基本
                     Case 14 ' YMNK
                         mstrSQL_Head = mstrSQL_Head & " , "
                         mstrSQL_Group = mstrSQL_Group & " , "
@@ -257,21 +257,21 @@ Partial Public Class mFrm買掛売掛明細
                 ' A comma is added for 1, 2, 4 to 6, 8 to 10 and 13. No comma is added for 3, 7 or
                 ' any other number above 10, since those emit no column. A new column number needs
                 ' a matching entry here.
-                If ((pintGet = 3) Or (pintGet = 7)) = True Or (pintGet <= C_ヒント Or pintGet = 13) = False Then
+                If ((i基本 = 3) Or (i基本 = 7)) = True Or (i基本 <= C_ヒント Or i基本 = 13) = False Then
                 Else
                     mstrSQL_Head = mstrSQL_Head & " , "
                     mstrSQL_Group = mstrSQL_Group & " , "
                 End If
             End If
 JunpSaki:
-            Select Case pintGet
+            Select Case i基本
                 Case 1
-                    mstrSQL_Head = mstrSQL_Head & " NVL(A.S_DATE ,0 ) AS  " & mstr基本(pintGet)
+                    mstrSQL_Head = mstrSQL_Head & " NVL(A.S_DATE ,0 ) AS  " & mstr基本(i基本)
                     mstrSQL_Group = mstrSQL_Group & " A.S_DATE "
 
                 Case 2
                     ' Store comes from Z; the join makes Z.ZTTENPO equal A.TENPO.
-                    mstrSQL_Head = mstrSQL_Head & " NVL(Z.ZTTENPO ,0 ) AS  " & mstr基本(pintGet)
+                    mstrSQL_Head = mstrSQL_Head & " NVL(Z.ZTTENPO ,0 ) AS  " & mstr基本(i基本)
                     mstrSQL_Group = mstrSQL_Group & " Z.ZTTENPO "
 
                 Case 3
@@ -279,43 +279,43 @@ JunpSaki:
                 Case 4
                     ' Customer (4) groups on Z.ZCD, the parent-resolved KAURKAN code, so child
                     ' customers roll up under the parent. Number 13 gives the individual customer.
-                    mstrSQL_Head = mstrSQL_Head & " NVL(Z.ZCD,  0 ) AS " & mstr基本(pintGet)
+                    mstrSQL_Head = mstrSQL_Head & " NVL(Z.ZCD,  0 ) AS " & mstr基本(i基本)
                     mstrSQL_Group = mstrSQL_Group & " Z.ZCD "
 
                 Case 5
-                    mstrSQL_Head = mstrSQL_Head & " NVL(A.KUBN,  0 ) AS " & mstr基本(pintGet)
+                    mstrSQL_Head = mstrSQL_Head & " NVL(A.KUBN,  0 ) AS " & mstr基本(i基本)
                     mstrSQL_Group = mstrSQL_Group & " A.KUBN "
 
                 Case 6
-                    mstrSQL_Head = mstrSQL_Head & " NVL(A.DENP,  0 ) AS " & mstr基本(pintGet)
+                    mstrSQL_Head = mstrSQL_Head & " NVL(A.DENP,  0 ) AS " & mstr基本(i基本)
                     mstrSQL_Group = mstrSQL_Group & " A.DENP "
 
                 Case 7
 
                 Case 8
-                    mstrSQL_Head = mstrSQL_Head & " NVL(A.DKUBN,  0 ) AS " & mstr基本(pintGet)
+                    mstrSQL_Head = mstrSQL_Head & " NVL(A.DKUBN,  0 ) AS " & mstr基本(i基本)
                     mstrSQL_Group = mstrSQL_Group & " A.DKUBN "
 
                 Case 9
-                    mstrSQL_Head = mstrSQL_Head & " NVL(A.REGNO,  0 ) AS " & mstr基本(pintGet)
+                    mstrSQL_Head = mstrSQL_Head & " NVL(A.REGNO,  0 ) AS " & mstr基本(i基本)
                     mstrSQL_Group = mstrSQL_Group & " A.REGNO "
 
                 Case 10
-                    mstrSQL_Head = mstrSQL_Head & " NVL(A.GYO,  0 ) AS " & mstr基本(pintGet)
+                    mstrSQL_Head = mstrSQL_Head & " NVL(A.GYO,  0 ) AS " & mstr基本(i基本)
                     mstrSQL_Group = mstrSQL_Group & " A.GYO "
 
                 Case 13
-                    mstrSQL_Head = mstrSQL_Head & " NVL(Z.ZKYAKU,  0 ) AS " & mstr基本(pintGet)
+                    mstrSQL_Head = mstrSQL_Head & " NVL(Z.ZKYAKU,  0 ) AS " & mstr基本(i基本)
                     mstrSQL_Group = mstrSQL_Group & " Z.ZKYAKU "
                 Case 14 ' YMNK
-                    mstrSQL_Head = mstrSQL_Head & " NVL(A.DATA2,  0 ) AS " & mstr基本(pintGet)
+                    mstrSQL_Head = mstrSQL_Head & " NVL(A.DATA2,  0 ) AS " & mstr基本(i基本)
                     mstrSQL_Group = mstrSQL_Group & " A.DATA2 "
                 Case 15 ' YMNK
-                    mstrSQL_Head = mstrSQL_Head & " NVL(A.DATA1,  0 ) AS " & mstr基本(pintGet)
+                    mstrSQL_Head = mstrSQL_Head & " NVL(A.DATA1,  0 ) AS " & mstr基本(i基本)
                     mstrSQL_Group = mstrSQL_Group & " A.DATA1 "
             End Select
 
-        Next i_mintGroup
+        Next i
 
     End Sub
 
@@ -405,68 +405,68 @@ JunpSaki:
     ''' from A.
     ''' </summary>
     Private Sub subUR売掛_基本_A()
-        Dim i_mintGroup As Integer
-        Dim pintGet As Integer
+        Dim i As Integer
+        Dim i基本 As Integer
 
-        For i_mintGroup = 0 To mintGROUP_Max
+        For i = 0 To mintGROUP_Max
 
-            pintGet = mintGroup(i_mintGroup)
+            i基本 = mintGroup(i)
 
-            If i_mintGroup = 0 Then
+            If i = 0 Then
                 mstrSQL_Group = mstrSQL_Group & " GROUP BY  "
             Else
-                If ((pintGet = 3) Or (pintGet = 7)) = True Or (pintGet <= C_ヒント Or pintGet = 13) = False Or mstrSQL_Group.EndsWith(" GROUP BY  ") Then
+                If ((i基本 = 3) Or (i基本 = 7)) = True Or (i基本 <= C_ヒント Or i基本 = 13) = False Or mstrSQL_Group.EndsWith(" GROUP BY  ") Then
                 Else
                     mstrSQL_Head = mstrSQL_Head & " , "
                     mstrSQL_Group = mstrSQL_Group & " , "
                 End If
             End If
 
-            Select Case pintGet
+            Select Case i基本
                 Case 1
-                    mstrSQL_Head = mstrSQL_Head & " NVL(A.S_DATE ,0 ) AS  " & mstr基本(pintGet)
+                    mstrSQL_Head = mstrSQL_Head & " NVL(A.S_DATE ,0 ) AS  " & mstr基本(i基本)
                     mstrSQL_Group = mstrSQL_Group & " A.S_DATE "
 
                 Case 2
-                    mstrSQL_Head = mstrSQL_Head & " NVL(A.TENPO ,0 ) AS  " & mstr基本(pintGet)
+                    mstrSQL_Head = mstrSQL_Head & " NVL(A.TENPO ,0 ) AS  " & mstr基本(i基本)
                     mstrSQL_Group = mstrSQL_Group & " A.TENPO "
 
                 Case 3
 
                 Case 4
-                    mstrSQL_Head = mstrSQL_Head & " NVL(A.KYAKU,  0 ) AS " & mstr基本(pintGet)
+                    mstrSQL_Head = mstrSQL_Head & " NVL(A.KYAKU,  0 ) AS " & mstr基本(i基本)
                     mstrSQL_Group = mstrSQL_Group & " A.KYAKU "
 
                 Case 5
                     ' For example, KUBN 11 is shown as 1. Grouping still uses the raw A.KUBN, and
                     ' a null KUBN shows as 0.
                     If gblnUseJUTZT = True Then
-                        mstrSQL_Head = mstrSQL_Head & " NVL(A.KUBN - 10,  0 ) AS " & mstr基本(pintGet)
+                        mstrSQL_Head = mstrSQL_Head & " NVL(A.KUBN - 10,  0 ) AS " & mstr基本(i基本)
                     Else
-                        mstrSQL_Head = mstrSQL_Head & " NVL(A.KUBN,  0 ) AS " & mstr基本(pintGet)
+                        mstrSQL_Head = mstrSQL_Head & " NVL(A.KUBN,  0 ) AS " & mstr基本(i基本)
                     End If
 
                     mstrSQL_Group = mstrSQL_Group & " A.KUBN "
 
                 Case 6
-                    mstrSQL_Head = mstrSQL_Head & " NVL(A.DENP,  0 ) AS " & mstr基本(pintGet)
+                    mstrSQL_Head = mstrSQL_Head & " NVL(A.DENP,  0 ) AS " & mstr基本(i基本)
                     mstrSQL_Group = mstrSQL_Group & " A.DENP "
 
                 Case 7
                 Case 8
-                    mstrSQL_Head = mstrSQL_Head & " NVL(A.DKUBN,  0 ) AS " & mstr基本(pintGet)
+                    mstrSQL_Head = mstrSQL_Head & " NVL(A.DKUBN,  0 ) AS " & mstr基本(i基本)
                     mstrSQL_Group = mstrSQL_Group & " A.DKUBN "
 
                 Case 9
-                    mstrSQL_Head = mstrSQL_Head & " NVL(A.REGNO,  0 ) AS " & mstr基本(pintGet)
+                    mstrSQL_Head = mstrSQL_Head & " NVL(A.REGNO,  0 ) AS " & mstr基本(i基本)
                     mstrSQL_Group = mstrSQL_Group & " A.REGNO "
 
                 Case 10
-                    mstrSQL_Head = mstrSQL_Head & " NVL(A.GYO,  0 ) AS " & mstr基本(pintGet)
+                    mstrSQL_Head = mstrSQL_Head & " NVL(A.GYO,  0 ) AS " & mstr基本(i基本)
                     mstrSQL_Group = mstrSQL_Group & " A.GYO "
 
             End Select
-        Next i_mintGroup
+        Next i
 
     End Sub
 

@@ -353,8 +353,8 @@ Partial Public Class mFrm買掛売掛明細
     End Sub
     Private Sub subDtb_Key()
 
-        Dim lngSort As Integer
-        Dim lngGrp As Integer
+        Dim intSort As Integer
+        Dim intGrp As Integer
         ' Sized by mintGROUP_Max, so with the reset value -1 the array is empty and the table gets
         ' no primary key.
         Dim Key(mintGROUP_Max) As DataColumn
@@ -364,10 +364,10 @@ Partial Public Class mFrm買掛売掛明細
         strSORT = "" 'データテーブルソート順初期化
 
         'ソートフラグが立っていたらデータテーブルにソート項目設定
-        For lngSort = 1 To C_ソート
-            If gParaソート(lngSort).blnSort_Flag = True Then
-                strSORT = strSORT + gParaソート(lngSort).strSort_Name
-                If gParaソート(lngSort).intSort_Type = 1 Then
+        For intSort = 1 To C_ソート
+            If gParaソート(intSort).blnSort_Flag = True Then
+                strSORT = strSORT + gParaソート(intSort).strSort_Name
+                If gParaソート(intSort).intSort_Type = 1 Then
                     strSORT = strSORT + " DESC "
                 End If
 
@@ -376,22 +376,22 @@ Partial Public Class mFrm買掛売掛明細
         Next
 
         'Groupで設定されているキーをすべてデータテーブルキーにする　2002-08-16
-        For lngGrp = 0 To mintGROUP_Max
+        For intGrp = 0 To mintGROUP_Max
 
             ' mintGroup holds indexes into mstr基本; entries 0 to mintGROUP_Max are read in order,
             ' so the key order follows the grouping order.
-            lngSort = mintGroup(lngGrp)
+            intSort = mintGroup(intGrp)
 
             'データテーブルのキーに登録する
-            Key(lngGrp) = mdtb明細.Columns.Add(mstr基本(lngSort), GetType(System.Int64))
-            mdtb明細.Columns(mstr基本(lngSort)).DefaultValue = 0
+            Key(intGrp) = mdtb明細.Columns.Add(mstr基本(intSort), GetType(System.Int64))
+            mdtb明細.Columns(mstr基本(intSort)).DefaultValue = 0
 
 
             'データテーブルの順番をソート順要素に入れる
-            If lngGrp = 0 Then
-                strSORT = strSORT & mstr基本(lngSort)
+            If intGrp = 0 Then
+                strSORT = strSORT & mstr基本(intSort)
             Else
-                strSORT = strSORT & "," & mstr基本(lngSort)
+                strSORT = strSORT & "," & mstr基本(intSort)
 
             End If
 
@@ -404,29 +404,29 @@ Partial Public Class mFrm買掛売掛明細
     End Sub
 
     Private Sub subDtb_Item()
-        Dim lngTorihiki As Integer
-        Dim lngMeisai As Integer
+        Dim intTorihiki As Integer
+        Dim intMeisai As Integer
         Dim strColum As String
 
 
         ' Column types by detail index: 1–15 Decimal, 16–17 String, 18–34 Decimal, 35–38 String,
         ' 39–42 Decimal. A column is made only when both the 取得 item and the detail item have
         ' blnGetFlag set.
-        For lngTorihiki = 1 To C_取得
+        For intTorihiki = 1 To C_取得
             '取得される項目以外は見ない
-            If gPara取得(lngTorihiki).blnGetFlag = True Then
+            If gPara取得(intTorihiki).blnGetFlag = True Then
                 'データテーブルの作成
                 'データテーブル用フィールド抽出
 
                 '取引明細の数値項目の抽出
 
-                For lngMeisai = 1 To 15
+                For intMeisai = 1 To 15
                     'その項目がVDにあるかどうか
-                    If gPara明細(lngMeisai).blnGetFlag = True Then
+                    If gPara明細(intMeisai).blnGetFlag = True Then
                         '数値項目
 
                         '      --- 名前作成   ---
-                        strColum = mstr取得(lngTorihiki) + mstr明細(lngMeisai)
+                        strColum = mstr取得(intTorihiki) + mstr明細(intMeisai)
                         ' The column name is the 取得 prefix plus the detail suffix, e.g. "K_KURI" +
                         ' "_KURI" gives "K_KURI_KURI". Detail items 4 and 20 both end in "_TAX",
                         ' so flagging both for one 取得 item makes the second Add fail with a
@@ -437,7 +437,7 @@ Partial Public Class mFrm買掛売掛明細
 
 
                         '2002-7-31 Define Decimal
-                        If lngTorihiki > 40 Then
+                        If intTorihiki > 40 Then
                             mdtb明細.Columns(strColum).Expression = ""
 
                         End If
@@ -445,39 +445,39 @@ Partial Public Class mFrm買掛売掛明細
                 Next
 
                 '文字項目の抽出
-                lngMeisai = 16
+                intMeisai = 16
                 Do
                     'その項目がVDにあるかどうか
-                    If gPara明細(lngMeisai).blnGetFlag = True Then
+                    If gPara明細(intMeisai).blnGetFlag = True Then
 
-                        strColum = mstr取得(lngTorihiki) + mstr明細(lngMeisai)
+                        strColum = mstr取得(intTorihiki) + mstr明細(intMeisai)
                         mdtb明細.Columns.Add(strColum, GetType(System.String))
                         mdtb明細.Columns(strColum).DefaultValue = ""
 
 
-                        If lngTorihiki > 40 Then
+                        If intTorihiki > 40 Then
                             mdtb明細.Columns(strColum).Expression = ""
 
                         End If
 
                     End If
-                    lngMeisai = lngMeisai + 1
+                    intMeisai = intMeisai + 1
 
-                Loop Until lngMeisai > 17
+                Loop Until intMeisai > 17
 
 
                 '日付の抽出
-                lngMeisai = 18
+                intMeisai = 18
                 Do
                     'その項目がVDにあるかどうか
-                    If gPara明細(lngMeisai).blnGetFlag = True Then
+                    If gPara明細(intMeisai).blnGetFlag = True Then
                         '数値項目
 
-                        strColum = mstr取得(lngTorihiki) + mstr明細(lngMeisai)
+                        strColum = mstr取得(intTorihiki) + mstr明細(intMeisai)
                         mdtb明細.Columns.Add(strColum, GetType(System.Decimal))
                         mdtb明細.Columns(strColum).DefaultValue = 0
 
-                        If lngTorihiki > 40 Then
+                        If intTorihiki > 40 Then
                             mdtb明細.Columns(strColum).Expression = ""
 
                         End If
@@ -485,22 +485,22 @@ Partial Public Class mFrm買掛売掛明細
                     End If
 
 
-                    lngMeisai = lngMeisai + 1
+                    intMeisai = intMeisai + 1
 
-                Loop Until lngMeisai > 34
+                Loop Until intMeisai > 34
 
                 '文字項目の抽出
-                lngMeisai = 35
+                intMeisai = 35
                 Do
                     'その項目がVDにあるかどうか
-                    If gPara明細(lngMeisai).blnGetFlag = True Then
+                    If gPara明細(intMeisai).blnGetFlag = True Then
                         '      --- 名前作成   ---
-                        strColum = mstr取得(lngTorihiki) + mstr明細(lngMeisai)
+                        strColum = mstr取得(intTorihiki) + mstr明細(intMeisai)
                         mdtb明細.Columns.Add(strColum, GetType(System.String))
                         mdtb明細.Columns(strColum).DefaultValue = ""
 
 
-                        If lngTorihiki > 40 Then
+                        If intTorihiki > 40 Then
                             mdtb明細.Columns(strColum).Expression = ""
 
                         End If
@@ -508,54 +508,54 @@ Partial Public Class mFrm買掛売掛明細
                     End If
 
 
-                    lngMeisai = lngMeisai + 1
+                    intMeisai = intMeisai + 1
 
-                Loop Until lngMeisai > 38
+                Loop Until intMeisai > 38
 
 
                 '日付の抽出
-                lngMeisai = 39
+                intMeisai = 39
                 Do
                     'その項目がVDにあるかどうか
-                    If gPara明細(lngMeisai).blnGetFlag = True Then
+                    If gPara明細(intMeisai).blnGetFlag = True Then
                         '      --- 名前作成   ---
-                        strColum = mstr取得(lngTorihiki) + mstr明細(lngMeisai)
+                        strColum = mstr取得(intTorihiki) + mstr明細(intMeisai)
                         mdtb明細.Columns.Add(strColum, GetType(System.Decimal))
                         mdtb明細.Columns(strColum).DefaultValue = 0
 
 
-                        If lngTorihiki > 40 Then
+                        If intTorihiki > 40 Then
                             mdtb明細.Columns(strColum).Expression = ""
 
                         End If
 
                     End If
-                    lngMeisai = lngMeisai + 1
+                    intMeisai = intMeisai + 1
 
-                Loop Until lngMeisai > C_明細
+                Loop Until intMeisai > C_明細
             End If
         Next
     End Sub
 
     Private Sub subDtb_Total()
-        Dim lngTorihiki As Integer
-        Dim lngMeisai As Integer
+        Dim intTorihiki As Integer
+        Dim intMeisai As Integer
         Dim strColum As String
         Dim strOld As String
         Dim strNew As String
-        Dim lngTotal As Integer
+        Dim intTotal As Integer
 
 
         ' Only TOT1–TOT9 (取得 41–49) become formula columns, and only over the numeric detail items
         ' 1–15.
-        For lngTorihiki = 41 To 49
+        For intTorihiki = 41 To 49
 
-            If gPara取得(lngTorihiki).blnGetFlag = True Then
-                For lngMeisai = 1 To 15
-                    If gPara明細(lngMeisai).blnGetFlag = True Then
+            If gPara取得(intTorihiki).blnGetFlag = True Then
+                For intMeisai = 1 To 15
+                    If gPara明細(intMeisai).blnGetFlag = True Then
 
 
-                        strColum = mstr取得(lngTorihiki) + mstr明細(lngMeisai)
+                        strColum = mstr取得(intTorihiki) + mstr明細(intMeisai)
                         ' Starts from the empty expression that subDtb_Item set, so each matching
                         ' 取得 item extends the formula. Every column named in it must already
                         ' exist, which means that 取得 item also needs blnGetFlag set, or assigning
@@ -566,15 +566,15 @@ Partial Public Class mFrm買掛売掛明細
                         ' intTotal41…49 adds that item's column with "+" when it is 1 and with "-"
                         ' for any other value. Example: intTotal41 = 1 on index 1 and 2 on index
                         ' 11 give TOT1_KURI the expression "+K_KURI_KURI-U_KURI_KURI".
-                        For lngTotal = 1 To C_取得
+                        For intTotal = 1 To C_取得
 
-                            If lngTotal < 40 Or lngTotal > 49 Then
-                                Select Case lngTorihiki
+                            If intTotal < 40 Or intTotal > 49 Then
+                                Select Case intTorihiki
                                     Case 41
-                                        If gPara取得(lngTotal).intTotal41 <> 0 Then
-                                            strNew = mstr取得(lngTotal) + mstr明細(lngMeisai)
+                                        If gPara取得(intTotal).intTotal41 <> 0 Then
+                                            strNew = mstr取得(intTotal) + mstr明細(intMeisai)
 
-                                            If gPara取得(lngTotal).intTotal41 = 1 Then
+                                            If gPara取得(intTotal).intTotal41 = 1 Then
                                                 strOld = strOld + "+" + strNew
 
                                             Else
@@ -586,10 +586,10 @@ Partial Public Class mFrm買掛売掛明細
                                         End If
 
                                     Case 42
-                                        If gPara取得(lngTotal).intTotal42 <> 0 Then
-                                            strNew = mstr取得(lngTotal) + mstr明細(lngMeisai)
+                                        If gPara取得(intTotal).intTotal42 <> 0 Then
+                                            strNew = mstr取得(intTotal) + mstr明細(intMeisai)
 
-                                            If gPara取得(lngTotal).intTotal42 = 1 Then
+                                            If gPara取得(intTotal).intTotal42 = 1 Then
                                                 strOld = strOld + "+" + strNew
 
                                             Else
@@ -601,9 +601,9 @@ Partial Public Class mFrm買掛売掛明細
                                         End If
 
                                     Case 43
-                                        If gPara取得(lngTotal).intTotal43 <> 0 Then
-                                            strNew = mstr取得(lngTotal) + mstr明細(lngMeisai)
-                                            If gPara取得(lngTotal).intTotal43 = 1 Then
+                                        If gPara取得(intTotal).intTotal43 <> 0 Then
+                                            strNew = mstr取得(intTotal) + mstr明細(intMeisai)
+                                            If gPara取得(intTotal).intTotal43 = 1 Then
                                                 strOld = strOld + "+" + strNew
 
                                             Else
@@ -615,10 +615,10 @@ Partial Public Class mFrm買掛売掛明細
                                         End If
 
                                     Case 44
-                                        If gPara取得(lngTotal).intTotal44 <> 0 Then
-                                            strNew = mstr取得(lngTotal) + mstr明細(lngMeisai)
+                                        If gPara取得(intTotal).intTotal44 <> 0 Then
+                                            strNew = mstr取得(intTotal) + mstr明細(intMeisai)
 
-                                            If gPara取得(lngTotal).intTotal44 = 1 Then
+                                            If gPara取得(intTotal).intTotal44 = 1 Then
                                                 strOld = strOld + "+" + strNew
 
                                             Else
@@ -630,10 +630,10 @@ Partial Public Class mFrm買掛売掛明細
                                         End If
 
                                     Case 45
-                                        If gPara取得(lngTotal).intTotal45 <> 0 Then
-                                            strNew = mstr取得(lngTotal) + mstr明細(lngMeisai)
+                                        If gPara取得(intTotal).intTotal45 <> 0 Then
+                                            strNew = mstr取得(intTotal) + mstr明細(intMeisai)
 
-                                            If gPara取得(lngTotal).intTotal45 = 1 Then
+                                            If gPara取得(intTotal).intTotal45 = 1 Then
                                                 strOld = strOld + "+" + strNew
 
                                             Else
@@ -645,10 +645,10 @@ Partial Public Class mFrm買掛売掛明細
                                         End If
 
                                     Case 46
-                                        If gPara取得(lngTotal).intTotal46 <> 0 Then
-                                            strNew = mstr取得(lngTotal) + mstr明細(lngMeisai)
+                                        If gPara取得(intTotal).intTotal46 <> 0 Then
+                                            strNew = mstr取得(intTotal) + mstr明細(intMeisai)
 
-                                            If gPara取得(lngTotal).intTotal46 = 1 Then
+                                            If gPara取得(intTotal).intTotal46 = 1 Then
                                                 strOld = strOld + "+" + strNew
 
                                             Else
@@ -660,10 +660,10 @@ Partial Public Class mFrm買掛売掛明細
                                         End If
 
                                     Case 47
-                                        If gPara取得(lngTotal).intTotal47 <> 0 Then
-                                            strNew = mstr取得(lngTotal) + mstr明細(lngMeisai)
+                                        If gPara取得(intTotal).intTotal47 <> 0 Then
+                                            strNew = mstr取得(intTotal) + mstr明細(intMeisai)
 
-                                            If gPara取得(lngTotal).intTotal47 = 1 Then
+                                            If gPara取得(intTotal).intTotal47 = 1 Then
                                                 strOld = strOld + "+" + strNew
 
                                             Else
@@ -675,10 +675,10 @@ Partial Public Class mFrm買掛売掛明細
                                         End If
 
                                     Case 48
-                                        If gPara取得(lngTotal).intTotal48 <> 0 Then
-                                            strNew = mstr取得(lngTotal) + mstr明細(lngMeisai)
+                                        If gPara取得(intTotal).intTotal48 <> 0 Then
+                                            strNew = mstr取得(intTotal) + mstr明細(intMeisai)
 
-                                            If gPara取得(lngTotal).intTotal48 = 1 Then
+                                            If gPara取得(intTotal).intTotal48 = 1 Then
                                                 strOld = strOld + "+" + strNew
 
                                             Else
@@ -690,10 +690,10 @@ Partial Public Class mFrm買掛売掛明細
                                         End If
 
                                     Case 49
-                                        If gPara取得(lngTotal).intTotal49 <> 0 Then
-                                            strNew = mstr取得(lngTotal) + mstr明細(lngMeisai)
+                                        If gPara取得(intTotal).intTotal49 <> 0 Then
+                                            strNew = mstr取得(intTotal) + mstr明細(intMeisai)
 
-                                            If gPara取得(lngTotal).intTotal49 = 1 Then
+                                            If gPara取得(intTotal).intTotal49 = 1 Then
                                                 strOld = strOld + "+" + strNew
 
                                             Else

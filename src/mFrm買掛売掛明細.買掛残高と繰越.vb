@@ -16,21 +16,21 @@ Partial Public Class mFrm買掛売掛明細
     ''' followed by mstr明細(n).
     ''' </summary>
     Private Sub sub買掛明細_合計(ByVal int取得 As Integer)
-        Dim int2 As Integer
-        Dim str2 As String
+        Dim i As Integer
+        Dim str親項目名 As String
 
-        str2 = mstr取得(int取得)
+        str親項目名 = mstr取得(int取得)
 
-        For int2 = 1 To C_明細
+        For i = 1 To C_明細
 
-            If gPara明細(int2).blnGetFlag = True Then
-                Dim str新項目 As String = str2 & mstr明細(int2)
-                Select Case int2
+            If gPara明細(i).blnGetFlag = True Then
+                Dim str項目名 As String = str親項目名 & mstr明細(i)
+                Select Case i
                     Case 1     '金額
                     Case 2     '仕入
-                        mstrSQL_Item = mstrSQL_Item & " ," & "CASE A.KUBN WHEN 1 THEN COALESCE(A.KKEIN ,0 ) ELSE 0 END AS " & str新項目
+                        mstrSQL_Item = mstrSQL_Item & " ," & "CASE A.KUBN WHEN 1 THEN COALESCE(A.KKEIN ,0 ) ELSE 0 END AS " & str項目名
                     Case 3     '企画
-                        mstrSQL_Item = mstrSQL_Item & " ," & "CASE A.KUBN WHEN 2 THEN COALESCE(A.KKEIN ,0 ) WHEN 3 THEN COALESCE(A.KKEIN ,0 ) ELSE 0 END AS " & str新項目
+                        mstrSQL_Item = mstrSQL_Item & " ," & "CASE A.KUBN WHEN 2 THEN COALESCE(A.KKEIN ,0 ) WHEN 3 THEN COALESCE(A.KKEIN ,0 ) ELSE 0 END AS " & str項目名
                     Case 4     '消費税
                         ' Tax is KKEIS minus KKEI, for TAXKUBN 0 and KUBN 1 to 3 only: KKEIS
                         ' 1100 and KKEI 1000 give 100. COALESCE wraps the difference, so a
@@ -40,7 +40,7 @@ Partial Public Class mFrm買掛売掛明細
                         mstrSQL_Item = mstrSQL_Item & "                   WHEN 2 THEN COALESCE(A.KKEIS - A.KKEI ,0 ) "
                         mstrSQL_Item = mstrSQL_Item & "                   WHEN 3 THEN COALESCE(A.KKEIS - A.KKEI ,0 ) "
                         mstrSQL_Item = mstrSQL_Item & "                   ELSE 0 END "
-                        mstrSQL_Item = mstrSQL_Item & "                 ELSE 0 END AS " & str新項目
+                        mstrSQL_Item = mstrSQL_Item & "                 ELSE 0 END AS " & str項目名
                     Case 5
                     Case 6
                     Case 7
@@ -50,16 +50,16 @@ Partial Public Class mFrm買掛売掛明細
                     Case 11
                     Case 12
                     Case 13     '前受け
-                        mstrSQL_Item = mstrSQL_Item & " ," & "CASE A.KUBN WHEN 11 THEN COALESCE(A.KKEIN ,0 ) ELSE 0 END AS " & str新項目
+                        mstrSQL_Item = mstrSQL_Item & " ," & "CASE A.KUBN WHEN 11 THEN COALESCE(A.KKEIN ,0 ) ELSE 0 END AS " & str項目名
                     Case 14     '判取金額
-                        mstrSQL_Item = mstrSQL_Item & " ," & "CASE A.KUBN WHEN 12 THEN COALESCE(A.KKEIN ,0 ) ELSE 0 END AS " & str新項目
+                        mstrSQL_Item = mstrSQL_Item & " ," & "CASE A.KUBN WHEN 12 THEN COALESCE(A.KKEIN ,0 ) ELSE 0 END AS " & str項目名
                     Case 15     '本体金額（測定送料含）
                         mstrSQL_Item = mstrSQL_Item & " ,CASE A.TAXKUBN WHEN 0 THEN "
                         mstrSQL_Item = mstrSQL_Item & "       CASE A.KUBN WHEN 1 THEN COALESCE(A.KKEI ,0 ) "
                         mstrSQL_Item = mstrSQL_Item & "                   WHEN 2 THEN COALESCE(A.KKEI ,0 ) "
                         mstrSQL_Item = mstrSQL_Item & "                   WHEN 3 THEN COALESCE(A.KKEI ,0 ) "
                         mstrSQL_Item = mstrSQL_Item & "                   ELSE 0 END "
-                        mstrSQL_Item = mstrSQL_Item & "                 ELSE 0 END AS " & str新項目
+                        mstrSQL_Item = mstrSQL_Item & "                 ELSE 0 END AS " & str項目名
                     Case 16     '現金金額
                     Case 17
                     Case 18
@@ -76,7 +76,7 @@ Partial Public Class mFrm買掛売掛明細
                         mstrSQL_Item = mstrSQL_Item & "                   WHEN 2 THEN COALESCE(A.KKEI ,0 ) "
                         mstrSQL_Item = mstrSQL_Item & "                   WHEN 3 THEN COALESCE(A.KKEI ,0 ) "
                         mstrSQL_Item = mstrSQL_Item & "                   ELSE 0 END "
-                        mstrSQL_Item = mstrSQL_Item & "                 ELSE 0 END AS " & str新項目
+                        mstrSQL_Item = mstrSQL_Item & "                 ELSE 0 END AS " & str項目名
                     Case 26     '税抜（非課税除く）
                         ' Only TAXKUBN 1 rows are counted here, and the value comes from KKEIS
                         ' rather than KKEI.
@@ -85,31 +85,31 @@ Partial Public Class mFrm買掛売掛明細
                         mstrSQL_Item = mstrSQL_Item & "                   WHEN 2 THEN COALESCE(A.KKEIS ,0 ) "
                         mstrSQL_Item = mstrSQL_Item & "                   WHEN 3 THEN COALESCE(A.KKEIS ,0 ) "
                         mstrSQL_Item = mstrSQL_Item & "                   ELSE 0 END "
-                        mstrSQL_Item = mstrSQL_Item & "       ELSE 0 END AS " & str新項目
+                        mstrSQL_Item = mstrSQL_Item & "       ELSE 0 END AS " & str項目名
                     Case 27     '非課税
                         mstrSQL_Item = mstrSQL_Item & " ,CASE A.TAXKUBN WHEN 2 THEN "
                         mstrSQL_Item = mstrSQL_Item & "       CASE A.KUBN WHEN 1 THEN COALESCE(A.KKEI ,0 ) "
                         mstrSQL_Item = mstrSQL_Item & "                   WHEN 2 THEN COALESCE(A.KKEI ,0 ) "
                         mstrSQL_Item = mstrSQL_Item & "                   WHEN 3 THEN COALESCE(A.KKEI ,0 ) "
                         mstrSQL_Item = mstrSQL_Item & "                   ELSE 0 END "
-                        mstrSQL_Item = mstrSQL_Item & "                 ELSE 0 END AS " & str新項目
+                        mstrSQL_Item = mstrSQL_Item & "                 ELSE 0 END AS " & str項目名
                     Case 28     '原価
                         mstrSQL_Item = mstrSQL_Item & " ,CASE A.KUBN WHEN 1 THEN COALESCE(A.KKEI ,0 ) "
                         mstrSQL_Item = mstrSQL_Item & "              WHEN 2 THEN COALESCE(A.KKEI ,0 ) "
                         mstrSQL_Item = mstrSQL_Item & "              WHEN 3 THEN COALESCE(A.KKEI ,0 ) "
-                        mstrSQL_Item = mstrSQL_Item & "              ELSE 0 END AS " & str新項目
+                        mstrSQL_Item = mstrSQL_Item & "              ELSE 0 END AS " & str項目名
                     Case 39     '税表示番号
                         ' Oracle accepts a column alias without AS.
-                        mstrSQL_Item = mstrSQL_Item & " ,COALESCE(A.TAXNO ,0 ) " & str新項目
+                        mstrSQL_Item = mstrSQL_Item & " ,COALESCE(A.TAXNO ,0 ) " & str項目名
                     Case 40     '税率
-                        mstrSQL_Item = mstrSQL_Item & " ,COALESCE(A.TAXRATE ,0 ) " & str新項目
+                        mstrSQL_Item = mstrSQL_Item & " ,COALESCE(A.TAXRATE ,0 ) " & str項目名
                     Case 41     '税表示番号（受上）
-                        mstrSQL_Item = mstrSQL_Item & " ,COALESCE(A.TAXNO_D ,0 ) " & str新項目
+                        mstrSQL_Item = mstrSQL_Item & " ,COALESCE(A.TAXNO_D ,0 ) " & str項目名
                     Case 42     '税率（受上）
-                        mstrSQL_Item = mstrSQL_Item & " ,COALESCE(A.TAXRATE_D ,0 ) " & str新項目
+                        mstrSQL_Item = mstrSQL_Item & " ,COALESCE(A.TAXRATE_D ,0 ) " & str項目名
                 End Select
             End If
-        Next int2
+        Next i
     End Sub
 
     ''' <summary>
@@ -169,15 +169,15 @@ Partial Public Class mFrm買掛売掛明細
     ''' list.
     ''' </summary>
     Private Sub sub買掛残高_アイテム(ByVal int取得 As Integer)
-        Dim int2 As Integer
-        Dim str2 As String
+        Dim i As Integer
+        Dim str親項目名 As String
 
-        str2 = mstr取得(int取得)
+        str親項目名 = mstr取得(int取得)
 
-        For int2 = 1 To C_明細
-            If gPara明細(int2).blnGetFlag = True Then
-                Dim str新項目 As String = str2 & mstr明細(int2)
-                Select Case int2
+        For i = 1 To C_明細
+            If gPara明細(i).blnGetFlag = True Then
+                Dim str項目名 As String = str親項目名 & mstr明細(i)
+                Select Case i
                     ' DECODE yields 0 for any other KUBN, so each SUM counts only its own
                     ' type. A SUM over no joined rows at all is still NULL, not 0.
                     Case 1     '金額
@@ -208,7 +208,7 @@ Partial Public Class mFrm買掛売掛明細
                             mstrSQL_Item = mstrSQL_Item & "  -SUM(DECODE (A.KUBN ,36,NVL(A.SKEI   ,0 ),0)) "
                             mstrSQL_Item = mstrSQL_Item & "  -SUM(DECODE (A.KUBN ,37,NVL(A.SKEI   ,0 ),0)) "
                             mstrSQL_Item = mstrSQL_Item & "  -SUM(DECODE (A.KUBN ,38,NVL(A.SKEI   ,0 ),0)) "
-                            mstrSQL_Item = mstrSQL_Item & "  -SUM(DECODE (A.KUBN ,39,NVL(A.SKEI   ,0 ),0)) AS " & str新項目
+                            mstrSQL_Item = mstrSQL_Item & "  -SUM(DECODE (A.KUBN ,39,NVL(A.SKEI   ,0 ),0)) AS " & str項目名
                         Else
                             mstrSQL_Item = mstrSQL_Item & " ,+SUM(DECODE (A.KUBN ,1 ,NVL(A.TKKEIN  ,0 ),0)) "
                             mstrSQL_Item = mstrSQL_Item & "  +SUM(DECODE (A.KUBN ,1 ,NVL(A.TAXKKIN ,0 ),0)) "
@@ -229,37 +229,37 @@ Partial Public Class mFrm買掛売掛明細
                             mstrSQL_Item = mstrSQL_Item & "  -SUM(DECODE (A.KUBN ,36,NVL(A.SKEI   ,0 ),0)) "
                             mstrSQL_Item = mstrSQL_Item & "  -SUM(DECODE (A.KUBN ,37,NVL(A.SKEI   ,0 ),0)) "
                             mstrSQL_Item = mstrSQL_Item & "  -SUM(DECODE (A.KUBN ,38,NVL(A.SKEI   ,0 ),0)) "
-                            mstrSQL_Item = mstrSQL_Item & "  -SUM(DECODE (A.KUBN ,39,NVL(A.SKEI   ,0 ),0)) AS " & str新項目
+                            mstrSQL_Item = mstrSQL_Item & "  -SUM(DECODE (A.KUBN ,39,NVL(A.SKEI   ,0 ),0)) AS " & str項目名
                         End If
                     Case 2     '仕入額
                         If gblnBudumi = True Then
                             mstrSQL_Item = mstrSQL_Item & " ,+SUM(DECODE (A.KUBN ,1 ,NVL(A.TSKKEIN ,0 ),0))  "
-                            mstrSQL_Item = mstrSQL_Item & "  +SUM(DECODE (A.KUBN ,21 ,NVL(A.TSKKEIN  ,0 ),0)) AS " & str新項目
+                            mstrSQL_Item = mstrSQL_Item & "  +SUM(DECODE (A.KUBN ,21 ,NVL(A.TSKKEIN  ,0 ),0)) AS " & str項目名
                         Else
                             mstrSQL_Item = mstrSQL_Item & " ,+SUM(DECODE (A.KUBN ,1 ,NVL(A.TKKEIN ,0 ),0))  "
-                            mstrSQL_Item = mstrSQL_Item & "  +SUM(DECODE (A.KUBN ,21 ,NVL(A.TKKEIN  ,0 ),0)) AS " & str新項目
+                            mstrSQL_Item = mstrSQL_Item & "  +SUM(DECODE (A.KUBN ,21 ,NVL(A.TKKEIN  ,0 ),0)) AS " & str項目名
                         End If
                     Case 3     '企画
                         If gblnBudumi = True Then
                             mstrSQL_Item = mstrSQL_Item & " ,+SUM(DECODE (A.KUBN ,2 ,NVL(A.TSKKEIN ,0 ),0)) "
                             mstrSQL_Item = mstrSQL_Item & "  +SUM(DECODE (A.KUBN ,23 ,NVL(A.TSKKEIN  ,0 ),0)) "
-                            mstrSQL_Item = mstrSQL_Item & "  +SUM(DECODE (A.KUBN ,3 ,NVL(A.TSKKEIN ,0 ),0)) AS " & str新項目
+                            mstrSQL_Item = mstrSQL_Item & "  +SUM(DECODE (A.KUBN ,3 ,NVL(A.TSKKEIN ,0 ),0)) AS " & str項目名
                         Else
                             mstrSQL_Item = mstrSQL_Item & " ,+SUM(DECODE (A.KUBN ,2 ,NVL(A.TKKEIN ,0 ),0)) "
                             mstrSQL_Item = mstrSQL_Item & "  +SUM(DECODE (A.KUBN ,23 ,NVL(A.TKKEIN  ,0 ),0)) "
-                            mstrSQL_Item = mstrSQL_Item & "  +SUM(DECODE (A.KUBN ,3 ,NVL(A.TKKEIN ,0 ),0)) AS " & str新項目
+                            mstrSQL_Item = mstrSQL_Item & "  +SUM(DECODE (A.KUBN ,3 ,NVL(A.TKKEIN ,0 ),0)) AS " & str項目名
                         End If
                     Case 4     '消費税
                         If gblnBudumi = True Then
                             mstrSQL_Item = mstrSQL_Item & " ,+SUM(DECODE (A.KUBN ,1 ,NVL(A.TAXSKKIN ,0 ),0)) "
                             mstrSQL_Item = mstrSQL_Item & "  +SUM(DECODE (A.KUBN ,2 ,NVL(A.TAXSKKIN ,0 ),0)) "
                             mstrSQL_Item = mstrSQL_Item & "  +SUM(DECODE (A.KUBN ,29 ,NVL(A.TAXSKKIN ,0 ),0)) "
-                            mstrSQL_Item = mstrSQL_Item & "  +SUM(DECODE (A.KUBN ,3 ,NVL(A.TAXSKKIN ,0 ),0)) AS " & str新項目
+                            mstrSQL_Item = mstrSQL_Item & "  +SUM(DECODE (A.KUBN ,3 ,NVL(A.TAXSKKIN ,0 ),0)) AS " & str項目名
                         Else
                             mstrSQL_Item = mstrSQL_Item & " ,+SUM(DECODE (A.KUBN ,1 ,NVL(A.TAXKKIN ,0 ),0)) "
                             mstrSQL_Item = mstrSQL_Item & "  +SUM(DECODE (A.KUBN ,2 ,NVL(A.TAXKKIN ,0 ),0)) "
                             mstrSQL_Item = mstrSQL_Item & "  +SUM(DECODE (A.KUBN ,29 ,NVL(A.TAXKKIN ,0 ),0)) "
-                            mstrSQL_Item = mstrSQL_Item & "  +SUM(DECODE (A.KUBN ,3 ,NVL(A.TAXKKIN ,0 ),0)) AS " & str新項目
+                            mstrSQL_Item = mstrSQL_Item & "  +SUM(DECODE (A.KUBN ,3 ,NVL(A.TAXKKIN ,0 ),0)) AS " & str項目名
                         End If
                     Case 5
                     Case 6     '値引
@@ -272,25 +272,25 @@ Partial Public Class mFrm買掛売掛明細
                         mstrSQL_Item = mstrSQL_Item & "  +SUM(DECODE (A.KUBN ,36,NVL(A.SKEI   ,0 ),0)) "
                         mstrSQL_Item = mstrSQL_Item & "  +SUM(DECODE (A.KUBN ,37,NVL(A.SKEI   ,0 ),0)) "
                         mstrSQL_Item = mstrSQL_Item & "  +SUM(DECODE (A.KUBN ,38,NVL(A.SKEI   ,0 ),0)) "
-                        mstrSQL_Item = mstrSQL_Item & "  +SUM(DECODE (A.KUBN ,39,NVL(A.SKEI   ,0 ),0)) AS " & str新項目
+                        mstrSQL_Item = mstrSQL_Item & "  +SUM(DECODE (A.KUBN ,39,NVL(A.SKEI   ,0 ),0)) AS " & str項目名
                     ' Item 15 uses SZEI_TAISYO_K whatever gblnBudumi is.
                     Case 15     '本体金額（測定送料含）
                         mstrSQL_Item = mstrSQL_Item & " ,+SUM(DECODE (A.KUBN ,1 ,NVL(A.SZEI_TAISYO_K ,0 ),0)) "
                         mstrSQL_Item = mstrSQL_Item & "  +SUM(DECODE (A.KUBN ,2 ,NVL(A.SZEI_TAISYO_K ,0 ),0)) "
-                        mstrSQL_Item = mstrSQL_Item & "  +SUM(DECODE (A.KUBN ,3 ,NVL(A.SZEI_TAISYO_K ,0 ),0)) AS " & str新項目
+                        mstrSQL_Item = mstrSQL_Item & "  +SUM(DECODE (A.KUBN ,3 ,NVL(A.SZEI_TAISYO_K ,0 ),0)) AS " & str項目名
                 End Select
             End If
-        Next int2
+        Next i
     End Sub
     Private Sub sub買掛残高_Where()
-        Dim int3 As Integer
+        Dim i As Integer
 
-        For int3 = 1 To C_基本
-            With gPara基本(int3)
+        For i = 1 To C_基本
+            With gPara基本(i)
                 ' Conditions are added only for flagged items. With item 1 unflagged, the
                 ' balance has no date bound at all.
                 If .blnWhereFlag = True Then
-                    Select Case int3
+                    Select Case i
                         Case 1     '計算書日付
                             ' Balance rows lie strictly between the pair's last carry-forward
                             ' date and the start date. With ZDDATE 100 and lngFrom 200, DDATE
@@ -317,7 +317,7 @@ Partial Public Class mFrm買掛売掛明細
                     End Select
                 End If
             End With
-        Next int3
+        Next i
     End Sub
     ''' <summary>
     ''' Builds the carry-forward query. It takes only KUBN 0 rows with DELDATE 0, whatever
@@ -454,14 +454,14 @@ Partial Public Class mFrm買掛売掛明細
         mstrSQL_From = mstrSQL_From & "  ) Z "
     End Sub
     Private Sub sub買掛繰越_アイテム(ByVal int取得 As Integer)
-        Dim str2 As String
+        Dim str親項目名 As String
 
-        str2 = mstr取得(int取得)
+        str親項目名 = mstr取得(int取得)
         ' Only item 1 yields a carry-forward column. With it unflagged, no item column is
         ' added.
         If gPara明細(eMeisai.Jo).blnGetFlag = True Then
-            Dim str新項目 As String = str2 & mstr明細(eMeisai.Jo)
-            mstrSQL_Item = mstrSQL_Item & " ,+SUM(NVL(A.ZAN ,0 ))　AS " & str新項目
+            Dim str項目名 As String = str親項目名 & mstr明細(eMeisai.Jo)
+            mstrSQL_Item = mstrSQL_Item & " ,+SUM(NVL(A.ZAN ,0 ))　AS " & str項目名
         End If
     End Sub
 
